@@ -42,6 +42,9 @@ Public NotInheritable Class BExVarPersonalize
                     ' variable object. Personalized items are built from the variable's current
                     ' values.
                     availItem.Tag = pSelections(var)
+                    ' Member-set variables have no entry in the table; their tag is built from the
+                    ' variable's current values like a personalized item's.
+                    If availItem.Tag Is Nothing Then availItem.Tag = SetNewTag(var)
                     ltvAvailableVariables.Items.AddRange(New ListViewItem() {availItem})
                 Else
                     Dim persItem As ListViewItem = New ListViewItem(New String() {var.Text, var.GetValueAsText(SELTPresentation.TEXT)})

@@ -344,6 +344,7 @@ Namespace Global.com.sap.bi.et.selector.api
         Public HierarchyName As String = ""
         Public HierarchyVersion As String = ""
         Public HierarchyDate As Date
+        Public HierarchyNode As String = ""
         Public HierarchySID As String = ""
     End Class
 
