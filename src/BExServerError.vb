@@ -13,6 +13,7 @@ Imports com.sap.bi.et.communication
 
 <CLSCompliant(False)> _
 Public Class BExServerError
+    Implements IBExMessagePopup
 
     Public Sub New(ByVal iMessages As BExMessages)
         MyBase.New()
@@ -140,4 +141,26 @@ Public Class BExServerError
             End If
         End If
     End Sub
+
+    Private ReadOnly Property PopupVisible() As Boolean Implements IBExMessagePopup.Visible
+        Get
+            Return Visible
+        End Get
+    End Property
+
+    Private Sub PopupClose() Implements IBExMessagePopup.Close
+        Close()
+    End Sub
+
+    Private Function PopupShowDialog() As DialogResult Implements IBExMessagePopup.ShowDialog
+        pMessages.Displayed = True
+        Return ShowDialog()
+    End Function
+
+    ''' <summary>The user's setting "X" opens the popup for every message, not only for errors.</summary>
+    Private ReadOnly Property DisplayAutomatically() As Boolean Implements IBExMessagePopup.DisplayAutomatically
+        Get
+            Return BExRegistryServices.RegistryGet("Analyzer", "DisplayMessagesAutomatically", "") = "X"
+        End Get
+    End Property
 End Class

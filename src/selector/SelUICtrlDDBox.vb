@@ -31,6 +31,8 @@ Namespace Global.com.sap.bi.et.selector.BExSelectorDialog
             pButton.Dock = DockStyle.Right
             pButton.Width = 24
             pButton.Text = "..."
+            ' A smaller font keeps the dots visible on a button as low as the screen's rows (21).
+            pButton.Font = New Font(Font.FontFamily, 6.5F)
             Controls.Add(pTextBox)
             Controls.Add(pButton)
             Height = pTextBox.PreferredHeight
@@ -201,7 +203,8 @@ Namespace Global.com.sap.bi.et.selector.BExSelectorDialog
                 lSign = "E"
                 iPart = iPart.Substring(1).Trim()
             End If
-            Dim lBounds() As String = iPart.Split(New String() {" - "}, StringSplitOptions.None)
+            ' Padded, so that "low -" and "- high" count as ranges with an empty end.
+            Dim lBounds() As String = (" " & iPart & " ").Split(New String() {" - "}, StringSplitOptions.None)
             Dim lLow As String = lBounds(0).Trim()
             If lLow = "" OrElse lBounds.Length > 2 OrElse (iPart.Contains("*") AndAlso (lBounds.Length = 2 OrElse Not pContext.AllowContainsPattern)) Then
                 Return Nothing
@@ -277,12 +280,19 @@ Namespace Global.com.sap.bi.et.selector.BExSelectorDialog
         End Sub
 
         ''' <summary>Enter reaches the form's accept button without leaving the field, so typed text is taken first.</summary>
-        Protected Overrides Function ProcessDialogKey(ByVal keyData As Keys) As Boolean
+        Protected Overrides Function ProcessCmdKey(ByRef msg As Message, ByVal keyData As Keys) As Boolean
             If keyData = Keys.Enter Then
                 CommitTypedText()
             End If
-            Return MyBase.ProcessDialogKey(keyData)
+            Return MyBase.ProcessCmdKey(msg, keyData)
         End Function
+
+        ''' <summary>Where Enter goes to the text box itself (Mono), it takes the typed text too.</summary>
+        Private Sub pTextBox_KeyDown(ByVal sender As Object, ByVal e As KeyEventArgs) Handles pTextBox.KeyDown
+            If e.KeyCode = Keys.Enter Then
+                CommitTypedText()
+            End If
+        End Sub
 
 #End Region
 

@@ -121,17 +121,6 @@ Namespace ReportingServerStandIn
             Return If(Value("Setting", "VALUE", "NAME", iName), "")
         End Function
 
-        ''' <summary>Stores a workbook setting in the system file.</summary>
-        Public Sub SetSetting(ByVal iName As String, ByVal iValue As String)
-            EnsureRunning()
-            Dim lRows As List(Of DataRow) = Rows("Setting", "NAME", iName)
-            If lRows.Count = 0 Then
-                lRows.Add(pData.Tables("Setting").Rows.Add(iName))
-            End If
-            lRows(0)("VALUE") = iValue
-            Save()
-        End Sub
-
         ''' <summary>Columns NAME, ONLINE, HANDLE, QUERY, QUERYTEXT, VIEW, VIEWTEXT, ASSIGNMENT ("VIEW" or "QUERY").</summary>
         Public Function GetDataProviders() As DataTable
             EnsureRunning()
@@ -389,7 +378,7 @@ Namespace ReportingServerStandIn
                         eMessages.Add(NewMessage("E", "VARCHECK", "002", lValue, lText, lName))
                     End If
                     If iValues.Columns.Contains(lColumn & "TEXT") Then
-                        lRow(lColumn & "TEXT") = lValueText
+                        lRow(lColumn & "TEXT") = If(lValueText, "")
                     End If
                 Next
                 If lOption = "BT" AndAlso Field(lRow, "LOW") <> "" AndAlso Field(lRow, "HIGH") <> "" AndAlso CompareValues(Field(lRow, "LOW"), Field(lRow, "HIGH")) > 0 Then
