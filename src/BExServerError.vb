@@ -63,7 +63,7 @@ Public Class BExServerError
                 Case BExMessage.MessageType.MsgTyA
                     lImageIndex = 2 'Error image
                 Case BExMessage.MessageType.MsgTyE
-                    lImageIndex = 0 'Warning image
+                    lImageIndex = 2 'Error image
                 Case BExMessage.MessageType.MsgTyI
                     lImageIndex = 1 'Info image
                 Case BExMessage.MessageType.MsgTyN
@@ -71,7 +71,7 @@ Public Class BExServerError
                 Case BExMessage.MessageType.MsgTyS
                     lImageIndex = 3 'Successful image
                 Case BExMessage.MessageType.MsgTyW
-                    lImageIndex = 2 'Error image
+                    lImageIndex = 0 'Warning image
             End Select
 
             ' The first cell stays empty because the Type column shows only the icon.
