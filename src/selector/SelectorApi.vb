@@ -62,186 +62,55 @@ Namespace Global.com.sap.bi.et.selector.api
     Public Class SelSelectedValue
         Implements ISelFullSelectedValue
 
-        Private pSign As String = "I"
-        Private pOperator As String = "EQ"
-        Private pLowInt As String = ""
-        Private pHighInt As String = ""
-        Private pLowExt As String = ""
-        Private pHighExt As String = ""
-        Private pLowIntNC As String = ""
-        Private pHighIntNC As String = ""
-        Private pLowExtNC As String = ""
-        Private pHighExtNC As String = ""
-        Private pLowText As String = ""
-        Private pHighText As String = ""
-        Private pLowFlag As SELTLowHighFlag
-        Private pHighFlag As SELTLowHighFlag
-        Private pInfoObjectName As String = ""
-        Private pHierName As String = ""
-        Private pHierNameFlag As SELTLowHighFlag
-        Private pNodeIObjName As String = ""
+        ' The NC forms give the plain forms until they are set themselves.
+        Private pValueLowIntNC, pValueHighIntNC, pValueLowExtNC, pValueHighExtNC As String
 
-        Public Property ValueSign() As String Implements ISelFullSelectedValue.ValueSign
+        Public Property ValueSign As String = "I" Implements ISelFullSelectedValue.ValueSign
+        Public Property ValueOperator As String = "EQ" Implements ISelFullSelectedValue.ValueOperator
+        Public Property ValueLowInt As String = "" Implements ISelFullSelectedValue.ValueLowInt
+        Public Property ValueHighInt As String = "" Implements ISelFullSelectedValue.ValueHighInt
+        Public Property ValueLowExt As String = "" Implements ISelFullSelectedValue.ValueLowExt
+        Public Property ValueHighExt As String = "" Implements ISelFullSelectedValue.ValueHighExt
+        Public Property ValueLowIntNC As String Implements ISelFullSelectedValue.ValueLowIntNC
             Get
-                Return pSign
+                Return If(pValueLowIntNC, ValueLowInt)
             End Get
             Set(ByVal value As String)
-                pSign = value
+                pValueLowIntNC = value
             End Set
         End Property
-
-        Public Property ValueOperator() As String Implements ISelFullSelectedValue.ValueOperator
+        Public Property ValueHighIntNC As String Implements ISelFullSelectedValue.ValueHighIntNC
             Get
-                Return pOperator
+                Return If(pValueHighIntNC, ValueHighInt)
             End Get
             Set(ByVal value As String)
-                pOperator = value
+                pValueHighIntNC = value
             End Set
         End Property
-
-        Public Property ValueLowInt() As String Implements ISelFullSelectedValue.ValueLowInt
+        Public Property ValueLowExtNC As String Implements ISelFullSelectedValue.ValueLowExtNC
             Get
-                Return pLowInt
+                Return If(pValueLowExtNC, ValueLowExt)
             End Get
             Set(ByVal value As String)
-                pLowInt = value
+                pValueLowExtNC = value
             End Set
         End Property
-
-        Public Property ValueHighInt() As String Implements ISelFullSelectedValue.ValueHighInt
+        Public Property ValueHighExtNC As String Implements ISelFullSelectedValue.ValueHighExtNC
             Get
-                Return pHighInt
+                Return If(pValueHighExtNC, ValueHighExt)
             End Get
             Set(ByVal value As String)
-                pHighInt = value
+                pValueHighExtNC = value
             End Set
         End Property
-
-        Public Property ValueLowExt() As String Implements ISelFullSelectedValue.ValueLowExt
-            Get
-                Return pLowExt
-            End Get
-            Set(ByVal value As String)
-                pLowExt = value
-            End Set
-        End Property
-
-        Public Property ValueHighExt() As String Implements ISelFullSelectedValue.ValueHighExt
-            Get
-                Return pHighExt
-            End Get
-            Set(ByVal value As String)
-                pHighExt = value
-            End Set
-        End Property
-
-        Public Property ValueLowIntNC() As String Implements ISelFullSelectedValue.ValueLowIntNC
-            Get
-                Return pLowIntNC
-            End Get
-            Set(ByVal value As String)
-                pLowIntNC = value
-            End Set
-        End Property
-
-        Public Property ValueHighIntNC() As String Implements ISelFullSelectedValue.ValueHighIntNC
-            Get
-                Return pHighIntNC
-            End Get
-            Set(ByVal value As String)
-                pHighIntNC = value
-            End Set
-        End Property
-
-        Public Property ValueLowExtNC() As String Implements ISelFullSelectedValue.ValueLowExtNC
-            Get
-                Return pLowExtNC
-            End Get
-            Set(ByVal value As String)
-                pLowExtNC = value
-            End Set
-        End Property
-
-        Public Property ValueHighExtNC() As String Implements ISelFullSelectedValue.ValueHighExtNC
-            Get
-                Return pHighExtNC
-            End Get
-            Set(ByVal value As String)
-                pHighExtNC = value
-            End Set
-        End Property
-
-        Public Property ValueLowText() As String Implements ISelFullSelectedValue.ValueLowText
-            Get
-                Return pLowText
-            End Get
-            Set(ByVal value As String)
-                pLowText = value
-            End Set
-        End Property
-
-        Public Property ValueHighText() As String Implements ISelFullSelectedValue.ValueHighText
-            Get
-                Return pHighText
-            End Get
-            Set(ByVal value As String)
-                pHighText = value
-            End Set
-        End Property
-
-        Public Property LowFlag() As SELTLowHighFlag Implements ISelFullSelectedValue.LowFlag
-            Get
-                Return pLowFlag
-            End Get
-            Set(ByVal value As SELTLowHighFlag)
-                pLowFlag = value
-            End Set
-        End Property
-
-        Public Property HighFlag() As SELTLowHighFlag Implements ISelFullSelectedValue.HighFlag
-            Get
-                Return pHighFlag
-            End Get
-            Set(ByVal value As SELTLowHighFlag)
-                pHighFlag = value
-            End Set
-        End Property
-
-        Public Property InfoObjectName() As String Implements ISelFullSelectedValue.InfoObjectName
-            Get
-                Return pInfoObjectName
-            End Get
-            Set(ByVal value As String)
-                pInfoObjectName = value
-            End Set
-        End Property
-
-        Public Property HierName() As String Implements ISelFullSelectedValue.HierName
-            Get
-                Return pHierName
-            End Get
-            Set(ByVal value As String)
-                pHierName = value
-            End Set
-        End Property
-
-        Public Property HierNameFlag() As SELTLowHighFlag Implements ISelFullSelectedValue.HierNameFlag
-            Get
-                Return pHierNameFlag
-            End Get
-            Set(ByVal value As SELTLowHighFlag)
-                pHierNameFlag = value
-            End Set
-        End Property
-
-        Public Property NodeIObjName() As String Implements ISelFullSelectedValue.NodeIObjName
-            Get
-                Return pNodeIObjName
-            End Get
-            Set(ByVal value As String)
-                pNodeIObjName = value
-            End Set
-        End Property
+        Public Property ValueLowText As String = "" Implements ISelFullSelectedValue.ValueLowText
+        Public Property ValueHighText As String = "" Implements ISelFullSelectedValue.ValueHighText
+        Public Property LowFlag As SELTLowHighFlag Implements ISelFullSelectedValue.LowFlag
+        Public Property HighFlag As SELTLowHighFlag Implements ISelFullSelectedValue.HighFlag
+        Public Property InfoObjectName As String = "" Implements ISelFullSelectedValue.InfoObjectName
+        Public Property HierName As String = "" Implements ISelFullSelectedValue.HierName
+        Public Property HierNameFlag As SELTLowHighFlag Implements ISelFullSelectedValue.HierNameFlag
+        Public Property NodeIObjName As String = "" Implements ISelFullSelectedValue.NodeIObjName
     End Class
 
     Public Interface ISelFullSelectedValues
