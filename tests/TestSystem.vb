@@ -65,11 +65,16 @@ Friend Module TestSystem
     ''' inside that form's own loop. A modal form that no action is left for is closed, so a test
     ''' fails instead of hanging.
     ''' </summary>
+    Private sAnswering As Timer
+
     Friend Sub AnswerDialogs(ByVal ParamArray iActions() As Action(Of Form))
         Dim lKnown As New HashSet(Of Form)(Application.OpenForms.Cast(Of Form)())
         Dim lPending As New Queue(Of Action(Of Form))(iActions)
         Dim lTicks As Integer = 0
         Dim lTimer As New Timer With {.Interval = 100}
+        ' A new call retires the previous one, so a finished test's answers can't take a later test's dialogs.
+        sAnswering?.Dispose()
+        sAnswering = lTimer
         AddHandler lTimer.Tick,
             Sub()
                 For Each lForm As Form In Application.OpenForms.Cast(Of Form)().ToList()
