@@ -133,29 +133,14 @@ Namespace Global.com.sap.bi.et.analyzer.api.variables
             For Each lBExValue As BExValue In pValues
                 Dim lValue As BExValues.VariableValue = lBExValue.GetValue
                 If lValue.IsEmpty() Then Continue For
-                Dim lText As String = Presentation(If(lValue.VarLowExt <> "", lValue.VarLowExt, lValue.LowInt), If(lInputField, "", lValue.VarLowText), iPresentation)
+                Dim lText As String = selector.BExSelectorDialog.SelUICtrlDDBox.FormatPart(If(lValue.VarLowExt <> "", lValue.VarLowExt, lValue.LowInt), If(lInputField, "", lValue.VarLowText), iPresentation)
                 If lValue.Operator = "BT" Then
-                    lText &= " - " & Presentation(If(lValue.VarHighExt <> "", lValue.VarHighExt, lValue.HighInt), lValue.VarHighText, iPresentation)
+                    lText &= " - " & selector.BExSelectorDialog.SelUICtrlDDBox.FormatPart(If(lValue.VarHighExt <> "", lValue.VarHighExt, lValue.HighInt), lValue.VarHighText, iPresentation)
                 End If
                 If lValue.Sign = "E" Then lText = "!" & lText
                 lParts.Add(lText)
             Next
             Return String.Join("; ", lParts)
-        End Function
-
-        ''' <summary>Key, text, "[key] text" or "text [key]" by the mode (default: text); the key alone when there is no text.</summary>
-        Friend Shared Function Presentation(ByVal iKey As String, ByVal iText As String, ByVal iPresentation As selector.api.SELTPresentation) As String
-            If iText = "" Then Return iKey
-            Select Case iPresentation
-                Case selector.api.SELTPresentation.seltpresKey
-                    Return iKey
-                Case selector.api.SELTPresentation.seltpresKeyText
-                    Return "[" & iKey & "] " & iText
-                Case selector.api.SELTPresentation.seltpresTextKey
-                    Return iText & " [" & iKey & "]"
-                Case Else
-                    Return iText
-            End Select
         End Function
 
     End Class
@@ -194,7 +179,7 @@ Namespace Global.com.sap.bi.et.analyzer.api.variables
         ''' <summary>Presents the member sets in this mode and sorts them by that presentation.</summary>
         Public Sub SortObjectValues(ByVal iMode As selector.api.SELTPresentation)
             For Each lMemberSet As MemberSet In pMemberSets
-                lMemberSet.pPresentation = Presentation(lMemberSet.Key, lMemberSet.Text, iMode)
+                lMemberSet.pPresentation = selector.BExSelectorDialog.SelUICtrlDDBox.FormatPart(lMemberSet.Key, lMemberSet.Text, iMode)
             Next
             pMemberSets.Sort(Function(iA, iB) String.Compare(iA.Presentation, iB.Presentation, StringComparison.CurrentCulture))
         End Sub
