@@ -1,4 +1,3 @@
-Imports System.Text.RegularExpressions
 Imports com.sap.bi.et.analyzer.api
 Imports com.sap.bi.et.analyzer.api.variables
 

@@ -1,7 +1,6 @@
 ' Stand-in for a commercial toolbar library (XP-style toolbars and menus) that cannot be had here.
 ' It keeps the names the variable screen uses and draws the toolbar with a ToolStrip: one button per
 ' item, a split button with a drop-down for a parent item, shortcuts caught on the toolbar's form.
-Imports System.Linq
 
 Namespace Syncfusion.Drawing
 
