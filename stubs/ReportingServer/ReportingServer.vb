@@ -8,7 +8,7 @@ Namespace ReportingServerStandIn
 
     ''' <summary>
     ''' One message of the server: type letter (S, I, N, W, E, A), class, number, the text from the
-    ''' text pool with &amp;1 to &amp;4 replaced by V1 to V4, and whether a long text exists.
+    ''' text pool with &amp;1 to &amp;4 replaced by V1 to V4.
     ''' </summary>
     Public Class ServerMessage
         Public MsgType As String = ""
@@ -19,7 +19,6 @@ Namespace ReportingServerStandIn
         Public V2 As String = ""
         Public V3 As String = ""
         Public V4 As String = ""
-        Public HasLongText As Boolean
     End Class
 
     ''' <summary>
@@ -86,7 +85,7 @@ Namespace ReportingServerStandIn
         End Property
 
         ''' <summary>The current user of the connected system.</summary>
-        Public ReadOnly Property User() As String
+        Private ReadOnly Property User() As String
             Get
                 EnsureRunning()
                 Return Value("User", "NAME")
@@ -449,8 +448,7 @@ Namespace ReportingServerStandIn
                 lText = lText.Replace("&" & lIndex, lValues(lIndex - 1))
             Next
             Return New ServerMessage With {.MsgType = iType, .MsgClass = iClass, .MsgNumber = iNumber, .Text = lText,
-                .V1 = lValues(0), .V2 = lValues(1), .V3 = lValues(2), .V4 = lValues(3),
-                .HasLongText = Value("LongText", "HTML", "CLASS", iClass, "NUMBER", iNumber) IsNot Nothing}
+                .V1 = lValues(0), .V2 = lValues(1), .V3 = lValues(2), .V4 = lValues(3)}
         End Function
 
 #End Region
