@@ -48,6 +48,7 @@ Partial Class BExSaveVariant
         'txtDescription
         '
         Me.txtDescription.Location = New System.Drawing.Point(140, 12)
+        Me.txtDescription.Margin = New System.Windows.Forms.Padding(3, 3, 3, 151)
         Me.txtDescription.MaxLength = 40
         Me.txtDescription.Name = "txtDescription"
         Me.txtDescription.Size = New System.Drawing.Size(252, 20)
@@ -182,6 +183,7 @@ Partial Class BExSaveVariant
         Me.pnlVariables.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
         Me.pnlVariables.ColumnStyles.Add(New System.Windows.Forms.ColumnStyle())
         Me.pnlVariables.Location = New System.Drawing.Point(13, 89)
+        Me.pnlVariables.Margin = New System.Windows.Forms.Padding(3, 3, 3, 74)
         Me.pnlVariables.MaximumSize = New System.Drawing.Size(450, 400)
         Me.pnlVariables.MinimumSize = New System.Drawing.Size(371, 20)
         Me.pnlVariables.Name = "pnlVariables"

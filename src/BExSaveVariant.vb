@@ -569,6 +569,17 @@ Public Class BExSaveVariant
 
     End Sub
 
+    ''' <summary>
+    ''' Under Mono, a list open from the start is built again after the form's auto scaling, which
+    ''' widens its check boxes beyond the list's width.
+    ''' </summary>
+    Private Sub BExSaveVariant_Load(ByVal sender As Object, ByVal e As EventArgs) Handles Me.Load
+        If pExcludeListVisible AndAlso Not Type.GetType("Mono.Runtime") Is Nothing Then
+            pVariantSelection.Clear()
+            InitializeVariablesPanel()
+        End If
+    End Sub
+
     Private Sub btnExpandCollapse_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnExpandCollapse.Click
         If Not pExcludeListVisible Then
             pExcludeListVisible = True

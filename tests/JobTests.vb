@@ -3,15 +3,14 @@ Imports com.sap.bi.et.analyzer.api.variables
 Imports com.sap.bi.et.selector.api
 Imports com.sap.bi.et.selector.BExSelectorDialog
 
-''' <summary>One short test for each job of the variable screen, through the forms as a caller uses them.</summary>
+''' <summary>One short test for each of jobs 1 and 2 of the variable screen, through the forms as a caller uses them.</summary>
 Public Class JobTests
 
     <Fact>
     Public Sub Job01_OpensWithVariablesGroupedByDataProviderInRankOrder()
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer())
-        Dim lGroups As List(Of String) = lScreen.pnlVariables.Controls.OfType(Of GroupBox)().OrderBy(Function(g) g.Top).Select(Function(g) g.Text).ToList()
-        Assert.Equal({"Variables for All Providers", "DP_1 - Sales Analysis", "Variables for All Providers", "DP_2 - Sales Analysis by Cost Center"}, lGroups)
-        Dim lLabels As List(Of String) = lScreen.pnlVariables.Controls.OfType(Of Label)().Where(Function(l) TypeOf l.Tag Is BExVariable).OrderBy(Function(l) l.Top).Select(Function(l) l.Text).ToList()
+        Assert.Equal({"Variables for All Providers", "DP_1 - Sales Analysis", "Variables for All Providers", "DP_2 - Sales Analysis by Cost Center"}, Groups(lScreen))
+        Dim lLabels As List(Of String) = NameLabels(lScreen)
         Assert.Equal("Calendar Year(*)", lLabels(1))
         Assert.Equal(7, lLabels.Count)
         Assert.Equal(1, lScreen.pnlVariables.Controls.OfType(Of TextBox)().Count())

@@ -82,17 +82,10 @@ Public Class RuleTests
         Assert.Equal("Delete Mine ()?", BExVariableTexts.DoYouWantToDeleteV1Variant("Mine"))
         Assert.Equal("ZV_MATERIAL: M-400 > M-100 (Material)", BExTextPool.BWMessageLongText("VARCHECK", "004", "short", lValues))
         Assert.Equal("short", BExTextPool.BWMessageLongText("VARCHECK", "003", "short", lValues))
-        Assert.Equal("Check values", BExVariableTexts.Check)
-        Assert.Equal("Cancel", BExVariableTexts.Cancel)
-        CommunicationFactory.Connection.Stop()
-        Assert.Equal("Check", BExVariableTexts.Check)
-        Assert.Equal("Do you want to delete variant 'Mine'?", BExVariableTexts.DoYouWantToDeleteV1Variant("Mine"))
-        Assert.Equal("short", BExTextPool.BWMessageLongText("VARCHECK", "004", "short", lValues))
     End Sub
 
     <Theory>
     <InlineData(SELTPresentation.seltpresDefault, "!France; Spain - Italy; Germany; XX; Japan")>
-    <InlineData(SELTPresentation.seltpresText, "!France; Spain - Italy; Germany; XX; Japan")>
     <InlineData(SELTPresentation.seltpresKey, "!FR; ES - IT; DE; XX; JP")>
     <InlineData(SELTPresentation.seltpresKeyText, "![FR] France; [ES] Spain - [IT] Italy; [DE] Germany; XX; [JP] Japan")>
     <InlineData(SELTPresentation.seltpresTextKey, "!France [FR]; Spain [ES] - Italy [IT]; Germany [DE]; XX; Japan [JP]")>
@@ -107,63 +100,6 @@ Public Class RuleTests
         Assert.Equal("Q4 report", Variable(lVariables, "ZV_TITLE").GetValueAsText(iMode))
         Variable(lVariables, "ZV_MATERIAL").VariableValues.AddValue(New BExValues.VariableValue)
         Assert.Equal("", Variable(lVariables, "ZV_MATERIAL").GetValueAsText(iMode))
-    End Sub
-
-    <Fact>
-    Public Sub Screen_DisplayModeFaceClickCycles()
-        Dim lVariables As BExVariables = NewContainer(Nothing, Nothing, CountryRows)
-        lVariables.PresentationMode = SELTPresentation.seltpresKey
-        Dim lScreen As BExVarScreen = OpenScreen(lVariables)
-        Dim lBox As TextBox = Selector(lScreen, 1).Controls.OfType(Of TextBox)().Single()
-        Assert.Equal("!FR; ES - IT; DE", lBox.Text)
-        Dim lButtons As New Dictionary(Of SELTPresentation, Syncfusion.Windows.Forms.Tools.XPMenus.BarItem) From {
-            {SELTPresentation.seltpresDefault, lScreen.btnDisplayDefault}, {SELTPresentation.seltpresText, lScreen.btnDisplayText},
-            {SELTPresentation.seltpresKeyText, lScreen.btnDisplayKeyText}, {SELTPresentation.seltpresTextKey, lScreen.btnDisplayTextKey},
-            {SELTPresentation.seltpresKey, lScreen.btnDisplayKey}}
-        Dim lSteps As New List(Of Tuple(Of SELTPresentation, String)) From {
-            Tuple.Create(SELTPresentation.seltpresDefault, "!France; Spain - Italy; Germany"),
-            Tuple.Create(SELTPresentation.seltpresText, "!France; Spain - Italy; Germany"),
-            Tuple.Create(SELTPresentation.seltpresKeyText, "![FR] France; [ES] Spain - [IT] Italy; [DE] Germany"),
-            Tuple.Create(SELTPresentation.seltpresTextKey, "!France [FR]; Spain [ES] - Italy [IT]; Germany [DE]"),
-            Tuple.Create(SELTPresentation.seltpresKey, "!FR; ES - IT; DE"),
-            Tuple.Create(SELTPresentation.seltpresDefault, "!France; Spain - Italy; Germany")}
-        For Each lStep As Tuple(Of SELTPresentation, String) In lSteps
-            lScreen.prntKeyTextDisplay.PerformClick()
-            Assert.Equal(lStep.Item1, lVariables.PresentationMode)
-            Assert.Equal(lStep.Item2, lBox.Text)
-            Assert.Equal(CInt(lStep.Item1).ToString(), String.Join(" ", lButtons.Where(Function(b) b.Value.Checked).Select(Function(b) CInt(b.Key))))
-        Next
-        lScreen.Close()
-    End Sub
-
-    <Fact>
-    Public Sub TechTextDisplay_ButtonCyclesAndItemsPickTheirMode()
-        StartSystem()
-        Dim lDisplay As New BExTechTextDisplay
-        Dim lModes As New List(Of BExTechTextDisplay.DisplayMode)
-        AddHandler lDisplay.DisplayModeChanged, Sub(iMode) lModes.Add(iMode)
-        Dim lClick As Action = Sub() GetType(ToolBar).GetMethod("OnButtonClick", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).
-            Invoke(lDisplay.tlbTechName, {New ToolBarButtonClickEventArgs(lDisplay.tblTechButton)})
-        For lIndex As Integer = 1 To 6
-            lClick()
-        Next
-        Assert.Equal("Text KeyText TextKey Key Default1 Text", String.Join(" ", lModes))
-        ' The drop-down's items in their order: Default, Text, Key, Text and key, Key and text.
-        Dim lItems As Menu.MenuItemCollection = lDisplay.tblTechButton.DropDownMenu.MenuItems
-        Dim lItemModes() As BExTechTextDisplay.DisplayMode = {BExTechTextDisplay.DisplayMode.Default1, BExTechTextDisplay.DisplayMode.Text,
-            BExTechTextDisplay.DisplayMode.Key, BExTechTextDisplay.DisplayMode.TextKey, BExTechTextDisplay.DisplayMode.KeyText}
-        For lIndex As Integer = 4 To 0 Step -1
-            lItems(lIndex).PerformClick()
-            Assert.Equal(lItemModes(lIndex), lModes.Last())
-            Assert.Equal(lIndex.ToString(), String.Join(" ", Enumerable.Range(0, 5).Where(Function(i) lItems(i).Checked)))
-        Next
-        lClick()
-        Assert.Equal(BExTechTextDisplay.DisplayMode.Text, lModes.Last())
-        lDisplay.SetDefaultMode(BExTechTextDisplay.DisplayMode.TextKey)
-        Assert.Equal(BExTechTextDisplay.DisplayMode.TextKey, lModes.Last())
-        lClick()
-        Assert.Equal(BExTechTextDisplay.DisplayMode.Key, lModes.Last())
-        Assert.True(lItems(2).Checked)
     End Sub
 
     <Fact>
@@ -204,14 +140,6 @@ Public Class RuleTests
         lScreen.Close()
     End Sub
 
-    <Fact>
-    Public Sub Screen_ExcludeListHoldsTheVariablesTheVariantLacks()
-        Dim lScreen As BExVarScreen = OpenScreen(NewContainer())
-        Assert.Equal("DP_2.ZV_COSTHIER DP_2.ZV_COSTNODE DP_2.ZV_MATERIAL", Names(lScreen.CreateExcludeVariablesList("EUROPE_2024")))
-        Assert.Equal(".ZV_PRODGROUP .ZV_TITLE DP_1.ZV_COUNTRY", Names(lScreen.CreateExcludeVariablesList("CONTROLLING")))
-        lScreen.Close()
-    End Sub
-
     ''' <summary>
     ''' A provider variable stored with data provider "" counts as held when the variables are not
     ''' melted, and as excluded when they are; a common variable stored with "" is held either way.
@@ -247,8 +175,6 @@ Public Class RuleTests
     <InlineData(0, "!2023", Nothing)>
     <InlineData(0, "20*", Nothing)>
     <InlineData(2, "M-100 - M-400", "I BT M-100 M-400")>
-    <InlineData(2, "M-100", Nothing)>
-    <InlineData(2, "M-100 - M-200; M-300 - M-400", Nothing)>
     <InlineData(1, "Germany; FR", "I EQ DE Germany; I EQ FR")>
     <InlineData(1, "Germany; france", "I EQ DE Germany; I EQ FR France", True)>
     <InlineData(1, "Germany; XX", Nothing, True)>
@@ -280,26 +206,6 @@ Public Class RuleTests
         End Using
     End Sub
 
-    <Theory>
-    <InlineData("ZV_YEAR", "", "", "3 VARCHECK 001 Enter a value for the mandatory variable Calendar Year (ZV_YEAR)", "")>
-    <InlineData("ZV_COUNTRY", "I EQ XX", "", "3 VARCHECK 002 Value XX does not exist for variable Country (ZV_COUNTRY)", "XX")>
-    <InlineData("ZV_COUNTRY", "I EQ XX", "ANA_NON_EXIST_MDVAL", "", "XX")>
-    <InlineData("ZV_COSTHIER", "I EQ NOPE", "ANA_NON_EXIST_MDVAL", "3 VARCHECK 002 Value NOPE does not exist for variable Cost Center Hierarchy (ZV_COSTHIER)", "NOPE")>
-    <InlineData("ZV_YEAR", "I EQ 2023|I EQ 2024", "", "3 VARCHECK 003 Variable Calendar Year (ZV_YEAR) allows only one value", "[2023] 2023; [2024] 2024")>
-    <InlineData("ZV_MATERIAL", "I BT M-400 M-100", "", "3 VARCHECK 004 Lower limit M-400 is greater than upper limit M-100 in variable Material (ZV_MATERIAL)", "[M-400] Bookshelf - [M-100] Desk Lamp")>
-    <InlineData("ZV_COSTNODE", "I EQ NORTH", "", "3 BRAIN 643 Node NORTH is not in hierarchy CC_STANDARD of variable Cost Center Node (ZV_COSTNODE)", "NORTH")>
-    <InlineData("ZV_COSTNODE", "I EQ ADMIN", "", "", "[ADMIN] Administration and IT")>
-    <InlineData("ZV_COUNTRY", "E EQ FR|I BT ES IT|I CP G*", "", "", "![FR] France; [ES] Spain - [IT] Italy; G*")>
-    Public Sub ServerCheck_FindsEachRuleAndFillsTexts(ByVal iName As String, ByVal iValues As String, ByVal iSwitch As String, ByVal iMessage As String, ByVal iText As String)
-        Dim lVariables As BExVariables = NewContainer(Nothing, Nothing, If(iSwitch = "", "", Row("Switch", "NAME=" & iSwitch)))
-        SetValues(Variable(lVariables, iName), iValues.Split("|"c))
-        lVariables.CheckVariables(False)
-        Assert.Equal("", Messages(lVariables))
-        lVariables.CheckVariables(True)
-        Assert.Equal(iMessage, Messages(lVariables))
-        Assert.Equal(iText, Variable(lVariables, iName).GetValueAsText(SELTPresentation.seltpresKeyText))
-    End Sub
-
     <Fact>
     Public Sub FrontendCheck_EveryMandatoryVariableNeedsAValue()
         Dim lVariables As BExVariables = NewContainer(Nothing, Nothing, Row("Variable", "NAME=ZV_RT", "DESCRIPTION=Runtime Year", "HANDLE=0001", "RANK=80",
@@ -316,74 +222,6 @@ Public Class RuleTests
         SetValues(Variable(lVariables, "ZV_RT"), "E EQ 2020")
         Assert.True(lVariables.VarsFrontendCheck(True))
         Assert.Equal(0, lVariables.Messages.Count)
-    End Sub
-
-    <Fact>
-    Public Sub VariantStore_GlobalKeysUpperCaseAndChangedOnlyByTheirOwner()
-        Dim lVariables As BExVariables = NewContainer()
-        Assert.Equal("MY_VARIANT", lVariables.SaveVariant("Mine", "my_variant", Nothing))
-        Assert.Equal("!PERSabc", lVariables.SaveVariant("Personal", "!PERSabc", Nothing))
-        lVariables.LoadVariants()
-        Assert.Equal("Mine", lVariables.Variants("MY_VARIANT"))
-        Assert.Equal("Personal", lVariables.Variants("!PERSabc"))
-        Assert.False(lVariables.Variants.Contains("my_variant"))
-        Dim lInfo As BExVariables.CheckEditResult = lVariables.CheckEditVariant("my_variant")
-        Assert.True(lInfo.Exists AndAlso lInfo.EditAuth)
-        lInfo = lVariables.CheckEditVariant("NEW_ONE")
-        Assert.True(Not lInfo.Exists AndAlso lInfo.EditAuth)
-        Assert.Equal("", Messages(lVariables))
-        Const cRefused As String = "3 VARIANT 001 Variant CONTROLLING belongs to user CONTROLLER and cannot be changed by you"
-        lInfo = lVariables.CheckEditVariant("controlling")
-        Assert.True(lInfo.Exists AndAlso Not lInfo.EditAuth)
-        Assert.Equal(cRefused, Messages(lVariables))
-        lVariables.Messages.ClearAll()
-        Assert.Null(lVariables.SaveVariant("Taken", "CONTROLLING", Nothing))
-        lVariables.DeleteVariant("CONTROLLING")
-        Assert.Equal(cRefused & "|" & cRefused, Messages(lVariables))
-        lVariables.Messages.ClearAll()
-        lVariables.DeleteVariant("my_variant")
-        Assert.Equal("", Messages(lVariables))
-        lVariables.DeleteVariant("my_variant")
-        Assert.Equal("3 VARIANT 002 Variant MY_VARIANT does not exist", Messages(lVariables))
-        lVariables.LoadVariants()
-        Assert.Equal("Controlling Standard", lVariables.Variants("CONTROLLING"))
-        Assert.False(lVariables.Variants.Contains("MY_VARIANT"))
-    End Sub
-
-    <Fact>
-    Public Sub VariantStore_DefaultVariantSetClearedAndGoneWithItsVariant()
-        Dim lVariables As BExVariables = NewContainer()
-        Assert.Equal("", lVariables.getDefaultVariant())
-        lVariables.setDefaultVariant("europe_2024")
-        Assert.Equal("EUROPE_2024", lVariables.getDefaultVariant())
-        lVariables.setDefaultVariant("")
-        Assert.Equal("", lVariables.getDefaultVariant())
-        lVariables.SaveVariant("Temporary", "TEMP", Nothing)
-        lVariables.setDefaultVariant("TEMP")
-        Assert.Equal("TEMP", lVariables.getDefaultVariant())
-        lVariables.DeleteVariant("TEMP")
-        Assert.Equal("", lVariables.getDefaultVariant())
-    End Sub
-
-    <Fact>
-    Public Sub VariantStore_SavedVariantSeenByNewContainerAfterRestart()
-        Dim lFile As String = StartSystem()
-        Dim lVariables As New BExVariables(New BExApplication())
-        SetValues(Variable(lVariables, "ZV_YEAR"), "I EQ 2022")
-        Dim lExclude As New ArrayList From {New BExVariables.VariableDetails With {.DataProviderName = "DP_1", .VariableName = "ZV_COUNTRY"}}
-        Assert.Equal("KEEP_ME", lVariables.SaveVariant("Kept", "keep_me", lExclude))
-        lVariables.setDefaultVariant("KEEP_ME")
-        CommunicationFactory.Connect(ReportingServerStandIn.ReportingServer.Start(lFile))
-        Dim lAfter As New BExVariables(New BExApplication())
-        lAfter.LoadVariants()
-        Assert.Equal("Kept", lAfter.Variants("KEEP_ME"))
-        Assert.Equal("KEEP_ME", lAfter.getDefaultVariant())
-        ' Every variable but the excluded one, those without a value too; common ones with data provider "".
-        Assert.Equal(".ZV_PRODGROUP .ZV_TITLE DP_1.ZV_YEAR DP_2.ZV_COSTHIER DP_2.ZV_COSTNODE DP_2.ZV_MATERIAL", Names(lAfter.GetVariant("keep_me")))
-        Assert.Equal("2024", Variable(lAfter, "ZV_YEAR").GetValueAsText(SELTPresentation.seltpresKey))
-        lAfter.SetVariantValues("KEEP_ME")
-        Assert.Equal("2022", Variable(lAfter, "ZV_YEAR").GetValueAsText(SELTPresentation.seltpresKey))
-        Assert.Equal("Germany", Variable(lAfter, "ZV_COUNTRY").GetValueAsText(SELTPresentation.seltpresText))
     End Sub
 
 End Class

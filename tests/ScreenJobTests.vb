@@ -14,14 +14,6 @@ Public Class ScreenJobTests
         Return iScreen.pnlVariables.Controls.OfType(Of T)().First(Function(c) c.Top = lTop AndAlso Not (TypeOf c Is Label AndAlso TypeOf c.Tag Is BExVariable))
     End Function
 
-    Private Shared Function NameLabels(ByVal iScreen As BExVarScreen) As List(Of String)
-        Return iScreen.pnlVariables.Controls.OfType(Of Label)().Where(Function(l) TypeOf l.Tag Is BExVariable).OrderBy(Function(l) l.Top).Select(Function(l) l.Text).ToList()
-    End Function
-
-    Private Shared Function Groups(ByVal iScreen As BExVarScreen) As List(Of String)
-        Return iScreen.pnlVariables.Controls.OfType(Of GroupBox)().OrderBy(Function(g) g.Top).Select(Function(g) g.Text).ToList()
-    End Function
-
     Private Shared Function Shown(ByVal iSelector As SelUICtrlDDBox) As String
         Return iSelector.Controls.OfType(Of TextBox)().Single().Text
     End Function
@@ -46,22 +38,6 @@ Public Class ScreenJobTests
         iSelector.Controls.OfType(Of Button)().Single().PerformClick()
     End Sub
 
-    ''' <summary>Reads the rows of the messages dialog ("icon class number text"), then presses OK or closes it.</summary>
-    Private Shared Function ReadMessages(ByVal eRows As List(Of String), Optional ByVal iOk As Boolean = True) As Action(Of Form)
-        Return Sub(iForm As Form)
-                   Dim lDialog As BExServerError = TryCast(iForm, BExServerError)
-                   If lDialog Is Nothing Then
-                       eRows.Add(iForm.GetType().Name)
-                       iForm.Close()
-                       Return
-                   End If
-                   For Each lItem As ListViewItem In lDialog.lstErrors.Items
-                       eRows.Add(lItem.ImageIndex & " " & lItem.SubItems(1).Text & " " & lItem.SubItems(2).Text & " " & lItem.SubItems(3).Text)
-                   Next
-                   If iOk Then lDialog.cmdOk.PerformClick() Else lDialog.Close()
-               End Sub
-    End Function
-
     ''' <summary>ShowDialog with a guard that closes the form when it is still open after 5 s.</summary>
     Private Shared Function ShowModal(ByVal iForm As Form) As DialogResult
         Using lGuard As New Timer With {.Interval = 5000}
@@ -71,10 +47,23 @@ Public Class ScreenJobTests
         End Using
     End Function
 
-    ''' <summary>Whether the variable is personalized in the system file, read by a server started anew on it.</summary>
-    Private Shared Function StoredPersonalized(ByVal iFile As String, ByVal iName As String) As Boolean
+    ''' <summary>The variable's personalized values (keys) in the system file, read by a server started anew on it; Nothing when it is not personalized.</summary>
+    Private Shared Function StoredPersonalization(ByVal iFile As String, ByVal iName As String) As String
         com.sap.bi.et.Communication.CommunicationFactory.Connect(ReportingServerStandIn.ReportingServer.Start(iFile))
-        Return Variable(New BExVariables(New BExApplication()), iName).Personalized = BExVariable.VariablePersonalization.VP_PERS
+        Dim lVariable As BExVariable = Variable(New BExVariables(New BExApplication()), iName)
+        Return If(lVariable.Personalized = BExVariable.VariablePersonalization.VP_PERS, lVariable.GetValueAsText(SELTPresentation.seltpresKey), Nothing)
+    End Function
+
+    ''' <summary>A query value table with a row per "VNAM,SIGN,OPT,LOW,HIGH,IOBJNM".</summary>
+    Private Shared Function QueryTable(ByVal ParamArray iRows() As String) As DataTable
+        Dim lTable As New DataTable
+        For Each lColumn As String In {"VNAM", "SIGN", "OPT", "LOW", "HIGH", "IOBJNM"}
+            lTable.Columns.Add(lColumn)
+        Next
+        For Each lRow As String In iRows
+            lTable.Rows.Add(lRow.Split(","c))
+        Next
+        Return lTable
     End Function
 
 #End Region
@@ -159,23 +148,41 @@ Public Class ScreenJobTests
             Function(iOk, iShowAll) Sub(iForm As Form)
                                         Dim lDialog As BExVarPersonalize = CType(iForm, BExVarPersonalize)
                                         If Not iShowAll Then
-                                            lDialog.ltvAvailableVariables.Items.Cast(Of ListViewItem)().First(Function(i) i.Text = "Country").Selected = True
-                                            CType(lDialog.Controls.Find("btnMoveRight", True)(0), Button).PerformClick()
+                                            For Each lName As String In {"Country", "Product Group"}
+                                                lDialog.ltvAvailableVariables.Items.Cast(Of ListViewItem)().First(Function(i) i.Text = lName).Selected = True
+                                                CType(lDialog.Controls.Find("btnMoveRight", True)(0), Button).PerformClick()
+                                            Next
                                         End If
                                         lDialog.chkShowInVarScreen.Checked = iShowAll
-                                        If iOk Then lDialog.cmdOk.PerformClick() Else lDialog.cmdCancel.PerformClick()
+                                        ' From the dialog's loop, so that the selector can be answered.
+                                        lDialog.BeginInvoke(Sub()
+                                                                If Not iShowAll Then lDialog.cmdModifySelections.PerformClick()
+                                                                If iOk Then lDialog.cmdOk.PerformClick() Else lDialog.cmdCancel.PerformClick()
+                                                            End Sub)
                                     End Sub
+        ' Modify Selections on Product Group offers its member sets.
+        Dim lOffered As New List(Of String)
+        Dim lPickNew As Action(Of Form) = Sub(iForm As Form)
+                                              Dim lList As ListView = iForm.Controls.OfType(Of ListView)().Single()
+                                              lOffered.AddRange(lList.Items.Cast(Of ListViewItem)().Select(Function(i) i.Text))
+                                              For Each lItem As ListViewItem In lList.Items
+                                                  lItem.Checked = lItem.Text = "New Products"
+                                              Next
+                                              iForm.AcceptButton.PerformClick()
+                                          End Sub
         ' Cancel changes nothing.
-        AnswerDialogs(lPersonalize(False, False))
+        AnswerDialogs(lPersonalize(False, False), lPickNew)
         lScreen.btnPersonalize.PerformClick()
+        Assert.Equal({"Top Sellers", "New Products", "All Products"}, lOffered)
         Assert.Contains("Country", NameLabels(lScreen))
-        Assert.False(StoredPersonalized(lFile, "ZV_COUNTRY"))
-        ' OK stores it and the screen is rebuilt without it.
-        AnswerDialogs(lPersonalize(True, False))
+        Assert.Null(StoredPersonalization(lFile, "ZV_PRODGROUP"))
+        ' OK stores them with the chosen member set and the screen is rebuilt without them.
+        AnswerDialogs(lPersonalize(True, False), lPickNew)
         lScreen.btnPersonalize.PerformClick()
         Assert.DoesNotContain("Country", NameLabels(lScreen))
-        Assert.Equal(6, NameLabels(lScreen).Count)
-        Assert.True(StoredPersonalized(lFile, "ZV_COUNTRY"))
+        Assert.Equal(5, NameLabels(lScreen).Count)
+        Assert.Equal("DE", StoredPersonalization(lFile, "ZV_COUNTRY"))
+        Assert.Equal("MS_NEW", StoredPersonalization(lFile, "ZV_PRODGROUP"))
         ' With "show personalized variables" the screen shows it again.
         AnswerDialogs(lPersonalize(True, True))
         lScreen.btnPersonalize.PerformClick()
@@ -232,7 +239,8 @@ Public Class ScreenJobTests
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer())
         Dim lBefore As String() = Directory.GetFiles(Path.GetTempPath(), "BExError_*.html")
         Dim lRows As New List(Of String)
-        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\VariableScreen\Analyzer", "DefaultBrowser", "true")
+        ' The browser, ln, links the file it is given into the current folder.
+        Microsoft.Win32.Registry.SetValue("HKEY_CURRENT_USER\Software\VariableScreen\Analyzer", "DefaultBrowser", "ln")
         Try
             AnswerDialogs(Sub(iForm As Form)
                               Dim lDialog As BExServerError = CType(iForm, BExServerError)
@@ -249,8 +257,14 @@ Public Class ScreenJobTests
         End Try
         ' Where backslash paths are not mapped (MONO_IOMAP unset) the file is not in the temp folder.
         Dim lFile As String = Directory.GetFiles(Path.GetTempPath(), "BExError_*.html").Except(lBefore).Single()
-        Dim lText As String = File.ReadAllText(lFile)
+        Dim lLink As String = Path.GetFullPath(Path.GetFileName(lFile))
+        For lWait As Integer = 1 To 50
+            If File.Exists(lLink) Then Exit For
+            Threading.Thread.Sleep(100)
+        Next
+        Dim lText As String = File.ReadAllText(lLink)
         File.Delete(lFile)
+        File.Delete(lLink)
         Assert.Single(lRows)
         Assert.Equal(0, lScreen.Variables.Application.Messages.Count)
         Assert.Contains("<h3>Mandatory variable Calendar Year</h3>", lText)
@@ -287,9 +301,15 @@ Public Class ScreenJobTests
         Dim lVariables As BExVariables = NewContainer()
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Dim lCountry As SelUICtrlDDBox = Row(Of SelUICtrlDDBox)(lScreen, "ZV_COUNTRY")
+        Dim lYear As SelUICtrlDDBox = Row(Of SelUICtrlDDBox)(lScreen, "ZV_YEAR")
         TypeInto(lCountry, "DE;FR")
         Assert.Equal(2, lCountry.Selections.Count)
+        ' A range is refused for a single value and marked until the screen shows the valid value again.
+        TypeInto(lYear, "2020 - 2022")
+        Assert.True(lYear.ContainsErrors)
         lScreen.btnCheck.PerformClick()
+        Assert.Equal("2024", Shown(lYear))
+        Assert.False(lYear.ContainsErrors)
         Assert.Equal("Germany; France", Row(Of Label)(lScreen, "ZV_COUNTRY").Text)
         Dim lChecked As New List(Of String)
         AnswerDialogs(Sub(iForm As Form)
@@ -360,13 +380,7 @@ Public Class ScreenJobTests
 
     <Fact>
     Public Sub Job15_QueryTablePrefillsEmptySelectorsByNameOrDescriptionAndChecksAtLoad()
-        Dim lTable As New DataTable
-        For Each lColumn As String In {"VNAM", "SIGN", "OPT", "LOW", "HIGH", "IOBJNM"}
-            lTable.Columns.Add(lColumn)
-        Next
-        lTable.Rows.Add("ZV_MATERIAL", "I", "BT", "M-100", "M-300", "0MATERIAL")
-        lTable.Rows.Add("Cost Center Hierarchy", "I", "EQ", "CC_REGIONS", "", "0COSTCENTER")
-        lTable.Rows.Add("Country", "I", "EQ", "FR", "", "0COUNTRY")
+        Dim lTable As DataTable = QueryTable("ZV_MATERIAL,I,BT,M-100,M-300,0MATERIAL", "Cost Center Hierarchy,I,EQ,CC_REGIONS,,0COSTCENTER", "Country,I,EQ,FR,,0COUNTRY")
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer(), lTable)
         ' The texts come from the check that ran by itself.
         Assert.Equal("Desk Lamp - Standing Desk", Row(Of Label)(lScreen, "ZV_MATERIAL").Text)
@@ -426,12 +440,7 @@ Public Class ScreenJobTests
         BExVarScreen.GetSelectorSelectionFromVariable(Variable(lVariables, "ZV_COSTNODE"), lSelections, lVariables)
         Assert.Equal("SALES CC_STANDARD", lSelections(0).ValueLowExt & " " & lSelections(0).HierName)
         ' The query table counts only for a variable without values, by description or name.
-        Dim lTable As New DataTable
-        For Each lColumn As String In {"VNAM", "SIGN", "OPT", "LOW", "HIGH", "IOBJNM"}
-            lTable.Columns.Add(lColumn)
-        Next
-        lTable.Rows.Add("Material", "I", "EQ", "M-200", "", "0MATERIAL")
-        lTable.Rows.Add("ZV_COUNTRY", "I", "EQ", "ES", "", "0COUNTRY")
+        Dim lTable As DataTable = QueryTable("Material,I,EQ,M-200,,0MATERIAL", "ZV_COUNTRY,I,EQ,ES,,0COUNTRY")
         BExVarScreen.GetSelectorSelectionFromQueryVariable(Variable(lVariables, "ZV_MATERIAL"), lSelections, lVariables, lTable)
         Assert.Equal("M-200 0MATERIAL", lSelections(0).ValueLowExt & " " & lSelections(0).InfoObjectName)
         BExVarScreen.GetSelectorSelectionFromQueryVariable(lCountry, lSelections, lVariables, lTable)

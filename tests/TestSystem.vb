@@ -2,6 +2,7 @@ Imports com.sap.bi.et.analyzer.api
 Imports com.sap.bi.et.analyzer.api.variables
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: TestSystem.DeleteSystemCopies>
 
 ''' <summary>
 ''' Starts the server stand-in on a fresh copy of the shipped system file with the switches,
@@ -9,6 +10,18 @@ Imports com.sap.bi.et.analyzer.api.variables
 ''' modal dialogs a test opens, so that no test waits on one.
 ''' </summary>
 Friend Module TestSystem
+
+    Private ReadOnly sCopies As New List(Of String)
+
+    ''' <summary>After each test, deletes the copies of the system file it started on.</summary>
+    Friend NotInheritable Class DeleteSystemCopies
+        Inherits Xunit.Sdk.BeforeAfterTestAttribute
+
+        Public Overrides Sub After(ByVal iTest As Reflection.MethodInfo)
+            sCopies.ForEach(AddressOf File.Delete)
+            sCopies.Clear()
+        End Sub
+    End Class
 
     ''' <summary>
     ''' iSwitches Nothing keeps the shipped switches; iSettings are "NAME=VALUE"; iExtraXml is
@@ -29,6 +42,7 @@ Friend Module TestSystem
         Next
         Dim lFile As String = Path.Combine(Path.GetTempPath(), "varscreen-test-" & Guid.NewGuid().ToString("N") & ".xml")
         File.WriteAllText(lFile, lText.Replace("<System>", "<System>" & iExtraXml))
+        sCopies.Add(lFile)
         com.sap.bi.et.Communication.CommunicationFactory.Connect(ReportingServerStandIn.ReportingServer.Start(lFile))
         Return lFile
     End Function
@@ -50,6 +64,14 @@ Friend Module TestSystem
         lScreen.Show()
         Application.DoEvents()
         Return lScreen
+    End Function
+
+    Friend Function NameLabels(ByVal iScreen As BExVarScreen) As List(Of String)
+        Return iScreen.pnlVariables.Controls.OfType(Of Label)().Where(Function(l) TypeOf l.Tag Is BExVariable).OrderBy(Function(l) l.Top).Select(Function(l) l.Text).ToList()
+    End Function
+
+    Friend Function Groups(ByVal iScreen As BExVarScreen) As List(Of String)
+        Return iScreen.pnlVariables.Controls.OfType(Of GroupBox)().OrderBy(Function(g) g.Top).Select(Function(g) g.Text).ToList()
     End Function
 
     Friend Function Variable(ByVal iVariables As BExVariables, ByVal iName As String) As BExVariable
@@ -92,6 +114,22 @@ Friend Module TestSystem
             End Sub
         lTimer.Start()
     End Sub
+
+    ''' <summary>Reads the rows of the messages dialog ("icon class number text"), then presses OK or closes it.</summary>
+    Friend Function ReadMessages(ByVal eRows As List(Of String), Optional ByVal iOk As Boolean = True) As Action(Of Form)
+        Return Sub(iForm As Form)
+                   Dim lDialog As BExServerError = TryCast(iForm, BExServerError)
+                   If lDialog Is Nothing Then
+                       eRows.Add(iForm.GetType().Name)
+                       iForm.Close()
+                       Return
+                   End If
+                   For Each lItem As ListViewItem In lDialog.lstErrors.Items
+                       eRows.Add(lItem.ImageIndex & " " & lItem.SubItems(1).Text & " " & lItem.SubItems(2).Text & " " & lItem.SubItems(3).Text)
+                   Next
+                   If iOk Then lDialog.cmdOk.PerformClick() Else lDialog.Close()
+               End Sub
+    End Function
 
     ''' <summary>An answer for a message box or dialog: closes it with that result.</summary>
     Friend Function Answer(ByVal iResult As DialogResult) As Action(Of Form)

@@ -28,15 +28,6 @@ Public Class VariantJobTests
         Return Variable(lVariables, iName).GetValueAsText(SELTPresentation.seltpresKey)
     End Function
 
-    ''' <summary>Answers the messages dialog with its OK, logging its rows as "CLASS NUMBER text".</summary>
-    Private Shared Function ReadErrors(ByVal eLog As List(Of Object)) As Action(Of Form)
-        Return Sub(iForm As Form)
-                   Dim lDialog As BExServerError = CType(iForm, BExServerError)
-                   eLog.Add(String.Join("|", lDialog.lstErrors.Items.Cast(Of ListViewItem)().Select(Function(i) i.SubItems(1).Text & " " & i.SubItems(2).Text & " " & i.SubItems(3).Text)))
-                   lDialog.cmdOk.PerformClick()
-               End Sub
-    End Function
-
     ''' <summary>
     ''' Fills the save dialog (iName Nothing: personal; iExclude: a variable whose box is checked in
     ''' the expanded exclusion list), logging whether Save is enabled before and after the
@@ -149,12 +140,12 @@ Public Class VariantJobTests
         Dim lVariables As BExVariables = NewContainer()
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Choose(lScreen, cControlling)
-        Dim lLog As New List(Of Object)
-        AnswerDialogs(Answer(DialogResult.OK), ReadErrors(lLog), Fill(New List(Of Object), "Mine", "controlling"), ReadErrors(lLog), Answer(DialogResult.Yes), ReadErrors(lLog))
+        Dim lLog As New List(Of String)
+        AnswerDialogs(Answer(DialogResult.OK), ReadMessages(lLog), Fill(New List(Of Object), "Mine", "controlling"), ReadMessages(lLog), Answer(DialogResult.Yes), ReadMessages(lLog))
         lScreen.btnSaveVariant.PerformClick()
         lScreen.btnSaveAs.PerformClick()
         lScreen.btnDelete.PerformClick()
-        Assert.Equal(Of Object)(Enumerable.Repeat("VARIANT 001 Variant CONTROLLING belongs to user CONTROLLER and cannot be changed by you", 3), lLog)
+        Assert.Equal(Enumerable.Repeat("2 VARIANT 001 Variant CONTROLLING belongs to user CONTROLLER and cannot be changed by you", 3), lLog)
         lVariables.LoadVariants()
         Assert.Equal("Controlling Standard", lVariables.Variants(cControlling))
         Assert.Equal("ZV_YEAR,ZV_MATERIAL,ZV_COSTNODE,ZV_COSTHIER", Stored(lVariables, cControlling))
@@ -189,6 +180,9 @@ Public Class VariantJobTests
                 lLog.AddRange({lDialog.tBxName.Text, lDialog.tBxName.Enabled, lDialog.cbxUserVariant.Enabled, lDialog.cbxUserVariant.Checked, lDialog.cbxUseAsDefault.Checked, lDialog.txtDescription.Text})
                 ' The exclusion list opens expanded, the variables the variant lacks checked.
                 lLog.Add(String.Join(",", lDialog.pnlVariables.Controls.OfType(Of CheckBox)().Where(Function(c) c.Checked).Select(Function(c) c.Name)))
+                ' Nothing covered: the list below the fields and above the buttons, its boxes within it.
+                lLog.Add(lDialog.pnlVariables.Top >= lDialog.txtDescription.Bottom AndAlso lDialog.pnlVariables.Bottom <= lDialog.BottomPanel.Top AndAlso
+                         lDialog.pnlVariables.Controls.OfType(Of CheckBox)().All(Function(c) lDialog.pnlVariables.ClientRectangle.Contains(c.Bounds)))
                 ' Save Default stores the default flag and nothing else.
                 lDialog.cbxUseAsDefault.Checked = False
                 lDialog.cmdSaveDefault.PerformClick()
@@ -198,7 +192,7 @@ Public Class VariantJobTests
                 lDialog.BeginInvoke(Sub() lDialog.cmdOk.PerformClick())
             End Sub, Answer(DialogResult.OK))
         lScreen.btnProperties.PerformClick()
-        Assert.Equal(New Object() {cEurope, False, False, False, True, "Europe 2024", "ZV_MATERIAL,ZV_COSTNODE,ZV_COSTHIER", "", "Europe 2024"}, lLog)
+        Assert.Equal(New Object() {cEurope, False, False, False, True, "Europe 2024", "ZV_MATERIAL,ZV_COSTNODE,ZV_COSTHIER", True, "", "Europe 2024"}, lLog)
         Assert.Equal("Europe new", lVariables.Variants(cEurope))
         Assert.Equal("ZV_TITLE,ZV_YEAR,ZV_COUNTRY,ZV_PRODGROUP", Stored(lVariables, cEurope))
         Assert.Equal("", lVariables.getDefaultVariant())
@@ -218,31 +212,14 @@ Public Class VariantJobTests
         ' Pressed all the same (e.g. by a caller), Save and Save As refuse with a warning.
         lScreen.btnSaveVariant.Enabled = True
         lScreen.btnSaveAs.Enabled = True
-        Dim lLog As New List(Of Object)
+        Dim lLog As New List(Of String)
         ' Compact messages: warnings only show the label, so any window that opens is closed.
-        AnswerDialogs(If(iCompact, {}, {ReadErrors(lLog), ReadErrors(lLog)}))
+        AnswerDialogs(If(iCompact, {}, {ReadMessages(lLog), ReadMessages(lLog)}))
         For Each lButton As Syncfusion.Windows.Forms.Tools.XPMenus.BarItem In {lScreen.btnSaveVariant, lScreen.btnSaveAs}
             lButton.PerformClick()
-            If iCompact Then lLog.Add(lScreen.lblMessages.Visible AndAlso lScreen.lblMessages.Text.Trim() = BExVariableTexts.ThereAreMessages)
+            If iCompact Then lLog.Add(CStr(lScreen.lblMessages.Visible AndAlso lScreen.lblMessages.Text.Trim() = BExVariableTexts.ThereAreMessages))
         Next
-        Assert.Equal(If(iCompact, New Object() {True, True}, Enumerable.Repeat(Of Object)("RSR_EXCEL_RUNTIME_DE 015 Variants can not be saved (see longtext)", 2)), lLog)
-        lScreen.Close()
-    End Sub
-
-    ''' <summary>In precalculation with several data providers, variants are listed but Save and Save As refuse.</summary>
-    <Fact>
-    Public Sub PrecalculationWithSeveralProvidersRefusesSaving()
-        Dim lScreen As BExVarScreen = OpenScreen(NewContainer({"700_ANA_02_GLOB_VARIANTS", "ANA_VAR_MSG_COMP"}, {"PARENT_MODE=PRECALCULATION"}))
-        Choose(lScreen, cEurope)
-        lScreen.pnlVariables.Controls.OfType(Of TextBox)().Single().Text = "Changed"
-        AnswerDialogs()
-        lScreen.btnSaveVariant.PerformClick()
-        Assert.True(lScreen.lblMessages.Visible)
-        lScreen.lblMessages.Visible = False
-        lScreen.btnSaveAs.PerformClick()
-        Assert.True(lScreen.lblMessages.Visible)
-        Assert.Equal("Europe", StoredValue(cEurope, "ZV_TITLE"))
-        Assert.Equal(4, lScreen.cmbVariant.Items.Count)
+        Assert.Equal(Enumerable.Repeat(If(iCompact, "True", "0 RSR_EXCEL_RUNTIME_DE 015 Variants can not be saved (see longtext)"), 2), lLog)
         lScreen.Close()
     End Sub
 

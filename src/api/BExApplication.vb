@@ -15,7 +15,7 @@ Namespace Global.com.sap.bi.et.analyzer.api
         End Class
 
         Public ReadOnly Property Properties As BExApplicationProperties
-        ''' <summary>Whether variants can be kept for this workbook (it is saved to the server with a data provider as parent).</summary>
+        ''' <summary>Whether variants can be kept for this workbook: the workbook's setting VARIANTS_POSSIBLE.</summary>
         Public ReadOnly Property areVariantsPossible As Boolean
         Public ReadOnly Property ParentType As variables.BExVariables.BExParentType
         Public ReadOnly Property DataProviders As ObjectModel.ReadOnlyCollection(Of BExDataProvider)
@@ -144,10 +144,13 @@ Namespace Global.com.sap.bi.et.analyzer.api
             Return Communication.CommunicationFactory.Connection.IsSwitchActive(iSwitch)
         End Function
 
-        ''' <summary>The user's folder for temporary files, without a trailing separator (callers append "\name").</summary>
+        ''' <summary>
+        ''' The user's folder for temporary files, with its trailing separator: a caller's "\name" then
+        ''' stays a path of that folder where the backslash is dropped, as in Process.Start's arguments under Mono.
+        ''' </summary>
         Public Shared ReadOnly Property Temp As String
             Get
-                Return IO.Path.GetTempPath().TrimEnd(IO.Path.DirectorySeparatorChar)
+                Return IO.Path.GetTempPath()
             End Get
         End Property
 

@@ -12,8 +12,8 @@ Namespace Global.com.sap.bi.et.analyzer.api.variables
         ''' (Int) and external (Ext) format, and its text.
         ''' </summary>
         Public Class VariableValue
-            Public VarID As String = ""
-            Public VarHandle As String = ""
+            Public VarID As String
+            Public VarHandle As String
             Public LowInt As String = ""
             Public HighInt As String = ""
             Public VarLowExt As String = ""

@@ -79,7 +79,7 @@ Namespace Global.com.sap.bi.et.analyzer.api.variables
             For Each lVariable As BExVariable In pVariables
                 ' The screen reads a member-set variable's first value, so it always has one.
                 If TypeOf lVariable Is BExMemberSetVariable AndAlso lVariable.VariableValues.Count = 0 Then
-                    lVariable.VariableValues.AddValue(New BExValues.VariableValue With {.VarID = lVariable.Name, .VarHandle = lVariable.Handle})
+                    lVariable.VariableValues.AddValue(New BExValues.VariableValue)
                 End If
                 lVariable.VariableValues.IsDirty = False
             Next
@@ -219,7 +219,7 @@ Namespace Global.com.sap.bi.et.analyzer.api.variables
                         If Not lFound Then lVariable.VariableValues.RemoveAll()
                         lFound = True
                         lVariable.VariableValues.AddValue(New BExValues.VariableValue With {
-                            .VarID = lVariable.Name, .VarHandle = lVariable.Handle, .Sign = CStr(lRow("SIGN")), .Operator = CStr(lRow("OPT")),
+                            .Sign = CStr(lRow("SIGN")), .Operator = CStr(lRow("OPT")),
                             .LowInt = CStr(lRow("LOW")), .VarLowExt = CStr(lRow("LOW")), .VarLowText = CStr(lRow("LOWTEXT")),
                             .HighInt = CStr(lRow("HIGH")), .VarHighExt = CStr(lRow("HIGH")), .VarHighText = CStr(lRow("HIGHTEXT"))})
                     End If
@@ -227,11 +227,10 @@ Namespace Global.com.sap.bi.et.analyzer.api.variables
             Next
         End Sub
 
-        ''' <summary>What value help offers for the variable: the nodes of a hierarchy-node variable's active hierarchy, the hierarchies of a hierarchy variable, the member sets of a member-set variable, else the info object's members. iWithValues False gives only the active hierarchy.</summary>
+        ''' <summary>What the server's value help offers for the variable, with the active hierarchy of a hierarchy-node variable. iWithValues False gives only the active hierarchy.</summary>
         Public Function GetF4Parameters(ByVal iVarKey As String, ByRef eActiveHierarchy As ActiveHierarchy, ByVal iWithValues As Boolean) As selector.api.SelVHParameters
             Dim lVariable As BExVariable = pVariables.Find(Function(iVariable) iVariable.VarKey = iVarKey)
             Dim lResult As New selector.api.SelVHParameters
-            lResult.InfoObjectName = lVariable.ObjectName
             eActiveHierarchy = New ActiveHierarchy
             Dim lHierarchyNode As Boolean = lVariable.VarType = BExVariable.VariableType.VAR_e_r_type_hierarchy_node AndAlso lVariable.HierarchyName <> ""
             If lHierarchyNode Then
@@ -245,23 +244,9 @@ Namespace Global.com.sap.bi.et.analyzer.api.variables
                 Next
             End If
             If Not iWithValues Then Return lResult
-            Dim lMembers As DataTable = Nothing
-            If lHierarchyNode Then
-                lMembers = Connection.GetHierarchyNodes(lVariable.ObjectName, lVariable.HierarchyName)
-            ElseIf lVariable.VarType = BExVariable.VariableType.VAR_e_r_type_hierarchy Then
-                For Each lRow As DataRow In Connection.GetHierarchies(lVariable.ObjectName).Rows
-                    lResult.Members.Add(New selector.api.SelVHMember(CStr(lRow("NAME")), CStr(lRow("TEXT"))))
-                Next
-            ElseIf TypeOf lVariable Is BExMemberSetVariable Then
-                lMembers = Connection.GetMemberSets(lVariable.Name)
-            Else
-                lMembers = Connection.GetMembers(lVariable.ObjectName)
-            End If
-            If lMembers IsNot Nothing Then
-                For Each lRow As DataRow In lMembers.Rows
-                    lResult.Members.Add(New selector.api.SelVHMember(CStr(lRow("KEY")), CStr(lRow("TEXT"))))
-                Next
-            End If
+            For Each lRow As DataRow In Connection.GetValueHelp(lVariable.Name).Rows
+                lResult.Members.Add(New selector.api.SelVHMember(CStr(lRow("KEY")), CStr(lRow("TEXT"))))
+            Next
             Return lResult
         End Function
 

@@ -45,15 +45,9 @@ Namespace Global.com.sap.bi.et.Communication
 
     ''' <summary>The server interface's structures; only the message structure is used.</summary>
     Public NotInheritable Class RSR_XLS_RFC
+        ''' <summary>A message; the library hands it on unread, so only its text is kept.</summary>
         Public Structure BICS_PROV_T_MESSAGE
-            Public MSGTY As String
-            Public MSGID As String
-            Public MSGNO As String
             Public MESSAGE As String
-            Public MSGV1 As String
-            Public MSGV2 As String
-            Public MSGV3 As String
-            Public MSGV4 As String
         End Structure
     End Class
 

@@ -14,7 +14,7 @@ Namespace Global.com.sap.bi.et.Communication
 
         Public Shared ReadOnly Property Connected() As Boolean
             Get
-                Return sServer IsNot Nothing AndAlso sServer.Running
+                Return sServer IsNot Nothing
             End Get
         End Property
 

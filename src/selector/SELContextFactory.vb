@@ -15,8 +15,8 @@ Namespace Global.com.sap.bi.et.selector.api
         End Function
 
         ''' <summary>
-        ''' The context value help opens on: the same selection object (not a copy), the values
-        ''' offered in iValueHelp and the active hierarchy's fields ("" and Nothing for none).
+        ''' The context value help opens on: the same selection object (not a copy) and the values
+        ''' offered in iValueHelp. The active hierarchy's fields do not change the context.
         ''' </summary>
         Public Shared Function GetDefaultContext(ByVal iSelectionObject As SelSelectionObject, ByVal iValueHelp As SelVHParameters, _
                 ByVal iHierarchyName As String, ByVal iHierarchyVersion As String, ByVal iHierarchyDate As Date, _
@@ -25,11 +25,6 @@ Namespace Global.com.sap.bi.et.selector.api
             lContext.SelectionObject = iSelectionObject
             lContext.Selections = New SelSelectedValues(iSelectionObject.InfoObjectName)
             lContext.ValueHelp = iValueHelp
-            lContext.HierarchyName = If(iHierarchyName, "")
-            lContext.HierarchyVersion = If(iHierarchyVersion, "")
-            lContext.HierarchyDate = iHierarchyDate
-            lContext.HierarchyNode = If(iHierarchyNode, "")
-            lContext.HierarchySID = If(iHierarchySID, "")
             Return lContext
         End Function
 

@@ -51,13 +51,14 @@ Namespace Global.com.sap.bi.et.selector.BExSelectorDialog
             End Set
         End Property
 
-        ''' <summary>Setting shows the values; a caller may also fill the list it gets in place and set it back.</summary>
+        ''' <summary>Setting shows the values, unmarked; a caller may also fill the list it gets in place and set it back.</summary>
         Public Property Selections() As ISelFullSelectedValues
             Get
                 Return pSelections
             End Get
             Set(ByVal value As ISelFullSelectedValues)
                 pSelections = value
+                ContainsErrors = False
                 ShowSelections()
             End Set
         End Property
@@ -217,17 +218,17 @@ Namespace Global.com.sap.bi.et.selector.BExSelectorDialog
                     Return Nothing
                 End If
                 Dim lHighMember As SelVHMember = FindMember(lHigh)
-                lValue = NewValue(pContext, KeyOf(lLowMember, lLow), TextOf(lLowMember))
+                lValue = NewValue(KeyOf(lLowMember, lLow), TextOf(lLowMember))
                 lValue.ValueOperator = "BT"
                 SetHigh(lValue, KeyOf(lHighMember, lHigh), TextOf(lHighMember))
             ElseIf iPart.Contains("*") Then
-                lValue = NewValue(pContext, lLow, "")
+                lValue = NewValue(lLow, "")
                 lValue.ValueOperator = "CP"
             Else
                 If lLowMember Is Nothing AndAlso pContext.ValueHelp IsNot Nothing AndAlso Not pIsNonExistingSupported Then
                     Return Nothing
                 End If
-                lValue = NewValue(pContext, KeyOf(lLowMember, lLow), TextOf(lLowMember))
+                lValue = NewValue(KeyOf(lLowMember, lLow), TextOf(lLowMember))
             End If
             lValue.ValueSign = lSign
             Return lValue
@@ -372,35 +373,15 @@ Namespace Global.com.sap.bi.et.selector.BExSelectorDialog
             Return String.Join("; ", lParts.ToArray())
         End Function
 
-        ''' <summary>
-        ''' An included single value (EQ) of the context's info object: internal, external and NC
-        ''' forms all the key, the active hierarchy's name when there is one.
-        ''' </summary>
-        Friend Shared Function NewValue(ByVal iContext As SelContext, ByVal iKey As String, ByVal iText As String) As ISelFullSelectedValue
-            Dim lValue As New SelSelectedValue
-            lValue.ValueSign = "I"
-            lValue.ValueOperator = "EQ"
-            lValue.ValueLowInt = iKey
-            lValue.ValueLowExt = iKey
-            lValue.ValueLowIntNC = iKey
-            lValue.ValueLowExtNC = iKey
-            lValue.ValueLowText = iText
-            lValue.LowFlag = SELTLowHighFlag.seltlowhighHIGH
-            lValue.InfoObjectName = iContext.SelectionObject.InfoObjectName
-            If iContext.HierarchyName <> "" Then
-                lValue.HierName = iContext.HierarchyName
-                lValue.HierNameFlag = SELTLowHighFlag.seltlowhighHIGH
-            End If
-            Return lValue
+        ''' <summary>An included single value (EQ): internal and external forms (and so their NC forms) the key.</summary>
+        Friend Shared Function NewValue(ByVal iKey As String, ByVal iText As String) As ISelFullSelectedValue
+            Return New SelSelectedValue With {.ValueLowInt = iKey, .ValueLowExt = iKey, .ValueLowText = iText}
         End Function
 
         Friend Shared Sub SetHigh(ByVal iValue As ISelFullSelectedValue, ByVal iKey As String, ByVal iText As String)
             iValue.ValueHighInt = iKey
             iValue.ValueHighExt = iKey
-            iValue.ValueHighIntNC = iKey
-            iValue.ValueHighExtNC = iKey
             iValue.ValueHighText = iText
-            iValue.HighFlag = SELTLowHighFlag.seltlowhighHIGH
         End Sub
 
 #End Region

@@ -85,29 +85,27 @@ Namespace Global.com.sap.bi.et.selector.BExSelectorDialog
         End Function
 
         ''' <summary>
-        ''' The values offered: the context's value help, else what the server holds for the
-        ''' context's info object (its hierarchies when the context's ValueSource is a
-        ''' SelHierMetaData, its members otherwise).
+        ''' The values offered: the context's value help, else the server's value help for the
+        ''' context's variable, as the screen's own value help offers it.
         ''' </summary>
         Friend Function OfferedValues() As List(Of SelVHMember)
             If pOffered Is Nothing Then
                 If pContext.ValueHelp IsNot Nothing Then
                     pOffered = pContext.ValueHelp.Members
                 Else
+                    ' The context's variable: the one of its handle and info object, a hierarchy variable where its ValueSource is a SelHierMetaData.
                     pOffered = New List(Of SelVHMember)
-                    Dim lInfoObject As String = pContext.SelectionObject.InfoObjectName
-                    If TypeOf pContext.ValueSource Is SelHierMetaData Then
-                        ' A hierarchy is shown by its description where the server gives one, else by its name.
-                        Dim lTable As DataTable = com.sap.bi.et.Communication.CommunicationFactory.Connection.GetHierarchies(lInfoObject)
-                        Dim lTextColumn As String = If(lTable.Columns.Contains("TEXT"), "TEXT", "NAME")
-                        For Each lRow As DataRow In lTable.Rows
-                            pOffered.Add(New SelVHMember(lRow("NAME").ToString(), lRow(lTextColumn).ToString()))
-                        Next
-                    Else
-                        For Each lRow As DataRow In com.sap.bi.et.Communication.CommunicationFactory.Connection.GetMembers(lInfoObject).Rows
-                            pOffered.Add(New SelVHMember(lRow("KEY").ToString(), lRow("TEXT").ToString()))
-                        Next
-                    End If
+                    Dim lServer As ReportingServerStandIn.ReportingServer = com.sap.bi.et.Communication.CommunicationFactory.Connection
+                    Dim lHierarchies As Boolean = TypeOf pContext.ValueSource Is SelHierMetaData
+                    For Each lVariable As DataRow In lServer.GetVariables().Rows
+                        If CStr(lVariable("HANDLE")) = pContext.SelectionObject.SessionHandle AndAlso CStr(lVariable("IOBJ")) = pContext.SelectionObject.InfoObjectName AndAlso _
+                                (CStr(lVariable("VARTYPE")) = "VAR_e_r_type_hierarchy") = lHierarchies Then
+                            For Each lRow As DataRow In lServer.GetValueHelp(CStr(lVariable("NAME"))).Rows
+                                pOffered.Add(New SelVHMember(CStr(lRow("KEY")), CStr(lRow("TEXT"))))
+                            Next
+                            Exit For
+                        End If
+                    Next
                 End If
             End If
             Return pOffered
@@ -230,7 +228,7 @@ Namespace Global.com.sap.bi.et.selector.BExSelectorDialog
             Dim lResult As New SelSelectedValues(lSelObj.InfoObjectName)
             Dim lNewRange As Boolean = iRangeLow <> "" AndAlso iRangeHigh <> ""
             For Each lKey As String In iCheckedKeys
-                lResult.Add(SelUICtrlDDBox.NewValue(pContext, lKey, TextOf(lKey)))
+                lResult.Add(SelUICtrlDDBox.NewValue(lKey, TextOf(lKey)))
             Next
             For Each lValue As ISelFullSelectedValue In pSelections
                 If lValue.ValueSign = "I" AndAlso lValue.ValueOperator = "EQ" Then
@@ -245,7 +243,7 @@ Namespace Global.com.sap.bi.et.selector.BExSelectorDialog
                 lResult.Add(lValue)
             Next
             If lNewRange Then
-                Dim lRange As ISelFullSelectedValue = SelUICtrlDDBox.NewValue(pContext, iRangeLow, TextOf(iRangeLow))
+                Dim lRange As ISelFullSelectedValue = SelUICtrlDDBox.NewValue(iRangeLow, TextOf(iRangeLow))
                 lRange.ValueOperator = "BT"
                 SelUICtrlDDBox.SetHigh(lRange, iRangeHigh, TextOf(iRangeHigh))
                 lResult.Add(lRange)

@@ -107,8 +107,8 @@ Namespace Global.com.sap.bi.et.selector.api
         Public Property ValueHighText As String = "" Implements ISelFullSelectedValue.ValueHighText
         Public Property LowFlag As SELTLowHighFlag Implements ISelFullSelectedValue.LowFlag
         Public Property HighFlag As SELTLowHighFlag Implements ISelFullSelectedValue.HighFlag
-        Public Property InfoObjectName As String = "" Implements ISelFullSelectedValue.InfoObjectName
-        Public Property HierName As String = "" Implements ISelFullSelectedValue.HierName
+        Public Property InfoObjectName As String Implements ISelFullSelectedValue.InfoObjectName
+        Public Property HierName As String Implements ISelFullSelectedValue.HierName
         Public Property HierNameFlag As SELTLowHighFlag Implements ISelFullSelectedValue.HierNameFlag
         Public Property NodeIObjName As String = "" Implements ISelFullSelectedValue.NodeIObjName
     End Class
@@ -126,11 +126,10 @@ Namespace Global.com.sap.bi.et.selector.api
     Public Class SelSelectedValues
         Implements ISelFullSelectedValues
 
-        Private ReadOnly pName As String
         Private ReadOnly pValues As New List(Of ISelFullSelectedValue)
 
+        ''' <summary>iName, the info object's, does not change the list.</summary>
         Public Sub New(ByVal iName As String)
-            pName = iName
         End Sub
 
         Public ReadOnly Property Count() As Integer Implements ISelFullSelectedValues.Count
@@ -165,14 +164,14 @@ Namespace Global.com.sap.bi.et.selector.api
     ''' <summary>What may be selected, and how.</summary>
     Public Class SelSelectionObject
         Public ValueMultiplicity As SELTMultiplicity = SELTMultiplicity.seltmultMANY
-        Public HierMultiplicity As SELTMultiplicity = SELTMultiplicity.seltmultNONE
+        Public HierMultiplicity As SELTMultiplicity
         Public RangeMultiplicity As SELTMultiplicity = SELTMultiplicity.seltmultMANY
         Public AllowExcludeOption As Boolean
         Public UseConcatenatedValue As Boolean
-        Public AllowFavourites As Boolean = True
-        Public AllowHistory As Boolean = True
-        Public AllowRestrictions As Boolean = True
-        Public AllowSettings As Boolean = True
+        Public AllowFavourites As Boolean
+        Public AllowHistory As Boolean
+        Public AllowRestrictions As Boolean
+        Public AllowSettings As Boolean
         Public AllowValueHelp As Boolean = True
         Public SessionHandle As String = ""
         Public MetaDataLoaded As Boolean
@@ -196,13 +195,12 @@ Namespace Global.com.sap.bi.et.selector.api
 
     ''' <summary>What value help offers for one variable, in the order given.</summary>
     Public Class SelVHParameters
-        Public InfoObjectName As String = ""
         Public ReadOnly Members As New List(Of SelVHMember)
     End Class
 
     Public Class SelContext
         Public SelectionObject As New SelSelectionObject
-        Public SelectorType As SELTSelectorType = SELTSelectorType.seltypMIXED
+        Public SelectorType As SELTSelectorType
         Public ValueSource As Object
         Public DisplayFormat As SELTPresentation
         Public AllowExternalInput As Boolean
@@ -210,11 +208,6 @@ Namespace Global.com.sap.bi.et.selector.api
         Public Selections As ISelFullSelectedValues
         ''' <summary>The values offered; Nothing when value help has not been asked yet.</summary>
         Public ValueHelp As SelVHParameters
-        Public HierarchyName As String = ""
-        Public HierarchyVersion As String = ""
-        Public HierarchyDate As Date
-        Public HierarchyNode As String = ""
-        Public HierarchySID As String = ""
     End Class
 
 End Namespace

@@ -40,16 +40,12 @@ Namespace ReportingServerStandIn
             "Variant:KEY,DESCRIPTION,OWNER,GLOBAL", "VariantValue:VARIANT," & cValueColumns, "DefaultVariant:USER,KEY",
             "Personalization:USER," & cValueColumns}
 
-        Private Shared sRunning As ReportingServer
-
         Private pFile As String
         Private pData As DataSet
         Private pCurrent As DataTable
-        Private pRunning As Boolean
 
         ''' <summary>
-        ''' Loads the system file and makes this server the running one. Throws when the file cannot
-        ''' be read.
+        ''' A server on the system file, loaded now. Throws when the file cannot be read.
         ''' </summary>
         Public Shared Function Start(ByVal iSystemFile As String) As ReportingServer
             Dim lServer As New ReportingServer
@@ -65,48 +61,28 @@ Namespace ReportingServerStandIn
             ' The current values live in memory only; the file keeps the values a run starts with.
             lServer.pCurrent = NewValuesTable()
             CopyRows(lServer.pData.Tables("Value").Rows.Cast(Of DataRow)(), lServer.pCurrent)
-            If sRunning IsNot Nothing Then
-                sRunning.pRunning = False
-            End If
-            lServer.pRunning = True
-            sRunning = lServer
             Return lServer
         End Function
-
-        ''' <summary>After Stop, Running is False and every call throws InvalidOperationException.</summary>
-        Public Sub [Stop]()
-            pRunning = False
-        End Sub
-
-        Public ReadOnly Property Running() As Boolean
-            Get
-                Return pRunning
-            End Get
-        End Property
 
         ''' <summary>The current user of the connected system.</summary>
         Private ReadOnly Property User() As String
             Get
-                EnsureRunning()
                 Return Value("User", "NAME")
             End Get
         End Property
 
         ''' <summary>True when the system lists the switch (for example "ANA_VAR_MSG_COMP").</summary>
         Public Function IsSwitchActive(ByVal iName As String) As Boolean
-            EnsureRunning()
             Return Rows("Switch", "NAME", iName).Count > 0
         End Function
 
         ''' <summary>The text pool's text of that group and number, with its &amp;1..&amp;4 placeholders; Nothing when the pool has none.</summary>
         Public Function ReadText(ByVal iGroup As String, ByVal iNumber As String) As String
-            EnsureRunning()
             Return Value("Text", "TEXT", "GROUP", iGroup, "NUMBER", iNumber)
         End Function
 
         ''' <summary>The message's long text (HTML, may hold &amp;1..&amp;4); Nothing when there is none.</summary>
         Public Function ReadLongText(ByVal iMsgClass As String, ByVal iNumber As String) As String
-            EnsureRunning()
             Return Value("LongText", "HTML", "CLASS", iMsgClass, "NUMBER", iNumber)
         End Function
 
@@ -116,13 +92,11 @@ Namespace ReportingServerStandIn
         ''' ("X"/""), SHOW_PERS_VARIABLES ("X"/""). "" when absent.
         ''' </summary>
         Public Function GetSetting(ByVal iName As String) As String
-            EnsureRunning()
             Return If(Value("Setting", "VALUE", "NAME", iName), "")
         End Function
 
         ''' <summary>Columns NAME, ONLINE, HANDLE, QUERY, QUERYTEXT, VIEW, VIEWTEXT, ASSIGNMENT ("VIEW" or "QUERY").</summary>
         Public Function GetDataProviders() As DataTable
-            EnsureRunning()
             Return pData.Tables("DataProvider").Copy()
         End Function
 
@@ -135,7 +109,6 @@ Namespace ReportingServerStandIn
         ''' (INPUT_OPTIONAL, INPUT_MANDATORY, INPUT_MANDATORY_AT_RUNTIME).
         ''' </summary>
         Public Function GetVariables() As DataTable
-            EnsureRunning()
             Dim lResult As New DataTable
             For Each lColumn As String In "NAME,DESCRIPTION,HANDLE,RANK,VARTYPE,PARSEL,CUSTEXIT,ENTRY,IOBJ,HELP,PERSONALIZED,HIERARCHY".Split(","c)
                 lResult.Columns.Add(lColumn, If(lColumn = "RANK", GetType(Integer), GetType(String)))
@@ -161,7 +134,6 @@ Namespace ReportingServerStandIn
 
         ''' <summary>The current values of all variables (personalized ones hold their personalized values).</summary>
         Public Function GetValues() As DataTable
-            EnsureRunning()
             Dim lResult As DataTable = NewValuesTable()
             Dim lPersonalized As List(Of DataRow) = Rows("Personalization", "USER", User)
             CopyRows(pCurrent.Rows.Cast(Of DataRow)().Where(Function(iRow) Not lPersonalized.Any(Function(iPers) Field(iPers, "VNAM") = Field(iRow, "VNAM"))), lResult)
@@ -178,7 +150,6 @@ Namespace ReportingServerStandIn
         ''' LOWTEXT and HIGHTEXT from the master data in the given table.
         ''' </summary>
         Public Function Check(ByVal iValues As DataTable) As List(Of ServerMessage)
-            EnsureRunning()
             Dim lMessages As New List(Of ServerMessage)
             For Each lVariable As DataRow In Variables()
                 CheckVariable(lVariable, iValues, lMessages)
@@ -196,39 +167,43 @@ Namespace ReportingServerStandIn
             Return lMessages
         End Function
 
-        ''' <summary>Columns KEY, TEXT: the master data of the info object.</summary>
-        Public Function GetMembers(ByVal iInfoObject As String) As DataTable
-            EnsureRunning()
-            Return Project(Rows("Member", "IOBJ", iInfoObject), "KEY,TEXT")
-        End Function
-
         ''' <summary>Columns KEY, TEXT: the member sets of a member-set variable.</summary>
         Public Function GetMemberSets(ByVal iVariableName As String) As DataTable
-            EnsureRunning()
             Return Project(Rows("MemberSet", "VNAM", iVariableName), "KEY,TEXT")
         End Function
 
         ''' <summary>Columns NAME, VERSION, DATE (yyyyMMdd), SID, TEXT: the hierarchies of the info object.</summary>
         Public Function GetHierarchies(ByVal iInfoObject As String) As DataTable
-            EnsureRunning()
             Return Project(Rows("Hierarchy", "IOBJ", iInfoObject), "NAME,VERSION,DATE,SID,TEXT")
         End Function
 
-        ''' <summary>Columns KEY, TEXT: the nodes of that hierarchy.</summary>
-        Public Function GetHierarchyNodes(ByVal iInfoObject As String, ByVal iHierarchyName As String) As DataTable
-            EnsureRunning()
-            Return Project(Rows("HierarchyNode", "IOBJ", iInfoObject, "HIERARCHY", iHierarchyName), "KEY,TEXT")
+        ''' <summary>Columns KEY, TEXT: what value help offers for the variable of that name, the keys its values are checked against.</summary>
+        Public Function GetValueHelp(ByVal iVariableName As String) As DataTable
+            Return ValueHelp(Rows("Variable", "NAME", iVariableName).First())
+        End Function
+
+        ''' <summary>The member sets of a member-set variable, the nodes of a node variable's active hierarchy, the hierarchies of a hierarchy variable, else the master data of its info object.</summary>
+        Private Function ValueHelp(ByVal iVariable As DataRow) As DataTable
+            Dim lObject As String = Field(iVariable, "IOBJ")
+            If Field(iVariable, "PARSEL") = "VAR_parameter_selection_memberset_selection" Then
+                Return GetMemberSets(Field(iVariable, "NAME"))
+            ElseIf Field(iVariable, "VARTYPE") = "VAR_e_r_type_hierarchy_node" Then
+                Return Project(Rows("HierarchyNode", "IOBJ", lObject, "HIERARCHY", Field(iVariable, "HIERARCHY")), "KEY,TEXT")
+            ElseIf Field(iVariable, "VARTYPE") = "VAR_e_r_type_hierarchy" Then
+                Dim lHierarchies As DataTable = Project(Rows("Hierarchy", "IOBJ", lObject), "NAME,TEXT")
+                lHierarchies.Columns("NAME").ColumnName = "KEY"
+                Return lHierarchies
+            End If
+            Return Project(Rows("Member", "IOBJ", lObject), "KEY,TEXT")
         End Function
 
         ''' <summary>Columns KEY, DESCRIPTION, OWNER, GLOBAL: the global variants and the user's personal ones.</summary>
         Public Function GetVariants() As DataTable
-            EnsureRunning()
             Return Project(Rows("Variant").Where(Function(iRow) IsVisible(iRow)), "KEY,DESCRIPTION,OWNER,GLOBAL")
         End Function
 
         ''' <summary>The variant's values in the value schema (DATAPROVIDER "" for common variables); Nothing when there is no such variant.</summary>
         Public Function GetVariantValues(ByVal iKey As String) As DataTable
-            EnsureRunning()
             Dim lVariant As DataRow = FindVariant(iKey)
             If lVariant Is Nothing OrElse Not IsVisible(lVariant) Then
                 Return Nothing
@@ -246,7 +221,6 @@ Namespace ReportingServerStandIn
         ''' eMessages when refused.
         ''' </summary>
         Public Function SaveVariant(ByVal iKey As String, ByVal iDescription As String, ByVal iValues As DataTable, ByVal eMessages As List(Of ServerMessage)) As String
-            EnsureRunning()
             Dim lKey As String = VariantKey(iKey)
             Dim lVariant As DataRow = FindVariant(lKey)
             If IsRefused(lVariant, eMessages) Then
@@ -267,7 +241,6 @@ Namespace ReportingServerStandIn
 
         ''' <summary>Deletes the variant (a global one only by its owner); the messages say why when refused.</summary>
         Public Function DeleteVariant(ByVal iKey As String) As List(Of ServerMessage)
-            EnsureRunning()
             Dim lMessages As New List(Of ServerMessage)
             Dim lVariant As DataRow = FindVariant(iKey)
             If lVariant Is Nothing Then
@@ -284,7 +257,6 @@ Namespace ReportingServerStandIn
 
         ''' <summary>Whether the variant exists and whether the user may change it; a refusal adds a message.</summary>
         Public Function CheckEditVariant(ByVal iKey As String, ByRef eExists As Boolean, ByRef eEditAuth As Boolean) As List(Of ServerMessage)
-            EnsureRunning()
             Dim lMessages As New List(Of ServerMessage)
             Dim lVariant As DataRow = FindVariant(iKey)
             eExists = lVariant IsNot Nothing
@@ -294,13 +266,11 @@ Namespace ReportingServerStandIn
 
         ''' <summary>The user's default variant key, "" for none.</summary>
         Public Function GetDefaultVariant() As String
-            EnsureRunning()
             Return If(Value("DefaultVariant", "KEY", "USER", User), "")
         End Function
 
         ''' <summary>Sets ("" clears) the user's default variant.</summary>
         Public Sub SetDefaultVariant(ByVal iKey As String)
-            EnsureRunning()
             RemoveRows(Rows("DefaultVariant", "USER", User))
             If iKey <> "" Then
                 pData.Tables("DefaultVariant").Rows.Add(User, VariantKey(iKey))
@@ -313,7 +283,6 @@ Namespace ReportingServerStandIn
         ''' after checking them as Check does; an error leaves the personalization unchanged.
         ''' </summary>
         Public Function PersonalizeVariable(ByVal iVariableName As String, ByVal iValues As DataTable) As List(Of ServerMessage)
-            EnsureRunning()
             Dim lMessages As New List(Of ServerMessage)
             Dim lVariable As DataRow = Rows("Variable", "NAME", iVariableName).FirstOrDefault()
             If lVariable IsNot Nothing Then
@@ -335,7 +304,6 @@ Namespace ReportingServerStandIn
 
         ''' <summary>Removes the variable's personalization.</summary>
         Public Function DeletePersonalization(ByVal iVariableName As String) As List(Of ServerMessage)
-            EnsureRunning()
             RemoveRows(Rows("Personalization", "USER", User, "VNAM", iVariableName))
             Save()
             Return New List(Of ServerMessage)
@@ -386,33 +354,15 @@ Namespace ReportingServerStandIn
             Next
         End Sub
 
-        ''' <summary>
-        ''' The keys a variable's values are taken from, with their texts: the member sets of a
-        ''' member-set variable, the nodes of a node variable's active hierarchy, the hierarchies of a
-        ''' hierarchy variable, else the master data of its info object (Nothing when it has none,
-        ''' so any value passes).
-        ''' </summary>
+        ''' <summary>The keys of the variable's value help with their texts; Nothing, so that any value passes, for a plain variable whose info object has no master data.</summary>
         Private Function KeysOf(ByVal iVariable As DataRow) As Dictionary(Of String, String)
-            Dim lObject As String = Field(iVariable, "IOBJ")
-            Dim lRows As List(Of DataRow)
-            Dim lKeyColumn As String = "KEY"
-            If Field(iVariable, "PARSEL") = "VAR_parameter_selection_memberset_selection" Then
-                lRows = Rows("MemberSet", "VNAM", Field(iVariable, "NAME"))
-            ElseIf Field(iVariable, "VARTYPE") = "VAR_e_r_type_hierarchy_node" Then
-                lRows = Rows("HierarchyNode", "IOBJ", lObject, "HIERARCHY", Field(iVariable, "HIERARCHY"))
-            ElseIf Field(iVariable, "VARTYPE") = "VAR_e_r_type_hierarchy" Then
-                lRows = Rows("Hierarchy", "IOBJ", lObject)
-                lKeyColumn = "NAME"
-            Else
-                lRows = Rows("Member", "IOBJ", lObject)
-                If lRows.Count = 0 Then
-                    Return Nothing
-                End If
-            End If
             Dim lKeys As New Dictionary(Of String, String)
-            For Each lRow As DataRow In lRows
-                lKeys(Field(lRow, lKeyColumn)) = Field(lRow, "TEXT")
+            For Each lRow As DataRow In ValueHelp(iVariable).Rows
+                lKeys(Field(lRow, "KEY")) = Field(lRow, "TEXT")
             Next
+            If lKeys.Count = 0 AndAlso Field(iVariable, "PARSEL") <> "VAR_parameter_selection_memberset_selection" AndAlso Not Field(iVariable, "VARTYPE").StartsWith("VAR_e_r_type_hierarchy") Then
+                Return Nothing
+            End If
             Return lKeys
         End Function
 
@@ -484,12 +434,6 @@ Namespace ReportingServerStandIn
 #End Region
 
 #Region "Tables"
-
-        Private Sub EnsureRunning()
-            If Not pRunning Then
-                Throw New InvalidOperationException("The reporting server is not running.")
-            End If
-        End Sub
 
         ''' <summary>Writes every table back to the system file, so the next run sees the change.</summary>
         Private Sub Save()
