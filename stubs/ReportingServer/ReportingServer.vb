@@ -182,7 +182,7 @@ Namespace ReportingServerStandIn
             Return ValueHelp(Rows("Variable", "NAME", iVariableName).First())
         End Function
 
-        ''' <summary>The member sets of a member-set variable, the nodes of a node variable's active hierarchy, the hierarchies of a hierarchy variable, else the master data of its info object.</summary>
+        ''' <summary>The member sets of a member-set variable, the nodes of a node variable's active hierarchy, the hierarchies of a hierarchy variable, else the master data of its info object (a table named Member).</summary>
         Private Function ValueHelp(ByVal iVariable As DataRow) As DataTable
             Dim lObject As String = Field(iVariable, "IOBJ")
             If Field(iVariable, "PARSEL") = "VAR_parameter_selection_memberset_selection" Then
@@ -194,7 +194,9 @@ Namespace ReportingServerStandIn
                 lHierarchies.Columns("NAME").ColumnName = "KEY"
                 Return lHierarchies
             End If
-            Return Project(Rows("Member", "IOBJ", lObject), "KEY,TEXT")
+            Dim lMembers As DataTable = Project(Rows("Member", "IOBJ", lObject), "KEY,TEXT")
+            lMembers.TableName = "Member"
+            Return lMembers
         End Function
 
         ''' <summary>Columns KEY, DESCRIPTION, OWNER, GLOBAL: the global variants and the user's personal ones.</summary>
@@ -356,13 +358,14 @@ Namespace ReportingServerStandIn
 
         ''' <summary>The keys of the variable's value help with their texts; Nothing, so that any value passes, for a plain variable whose info object has no master data.</summary>
         Private Function KeysOf(ByVal iVariable As DataRow) As Dictionary(Of String, String)
-            Dim lKeys As New Dictionary(Of String, String)
-            For Each lRow As DataRow In ValueHelp(iVariable).Rows
-                lKeys(Field(lRow, "KEY")) = Field(lRow, "TEXT")
-            Next
-            If lKeys.Count = 0 AndAlso Field(iVariable, "PARSEL") <> "VAR_parameter_selection_memberset_selection" AndAlso Not Field(iVariable, "VARTYPE").StartsWith("VAR_e_r_type_hierarchy") Then
+            Dim lValueHelp As DataTable = ValueHelp(iVariable)
+            If lValueHelp.TableName = "Member" AndAlso lValueHelp.Rows.Count = 0 Then
                 Return Nothing
             End If
+            Dim lKeys As New Dictionary(Of String, String)
+            For Each lRow As DataRow In lValueHelp.Rows
+                lKeys(Field(lRow, "KEY")) = Field(lRow, "TEXT")
+            Next
             Return lKeys
         End Function
 
