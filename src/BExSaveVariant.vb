@@ -155,7 +155,8 @@ Public Class BExSaveVariant
         Cursor = Cursors.Arrow
     End Sub
 
-    Private Sub savePersonalVariant()
+    ''' <summary>Returns False when the user declines to save under an existing description.</summary>
+    Private Function savePersonalVariant() As Boolean
         Dim lMResult As MsgBoxResult = MsgBoxResult.Ok
         ' Personal variants are checked for duplicates by description. Global variants are checked
         ' by technical name through CheckEditVariant.
@@ -174,7 +175,8 @@ Public Class BExSaveVariant
             End If
             updateDefaultVariant()
         End If
-    End Sub
+        Return lMResult = MsgBoxResult.Ok
+    End Function
 
     Private Sub updateDefaultVariant()
         ' The default is cleared only if this variant is the current default and the box is
@@ -435,9 +437,10 @@ Public Class BExSaveVariant
                 If Me.pSaveAsMode Then  ' => Create a new variant
                     If Me.cbxUserVariant.Checked Then
                         Trace.WriteLine("BExSaveVariant.cmdOk_Click-03-a")
-                        savePersonalVariant()
-                        RaiseEvent OkPressed(tBxName.Text, txtDescription.Text)
-                        lCloseForm = True
+                        If savePersonalVariant() Then
+                            RaiseEvent OkPressed(tBxName.Text, txtDescription.Text)
+                            lCloseForm = True
+                        End If
                     Else
                         Trace.WriteLine("BExSaveVariant.cmdOk_Click-03-b")
                         lCheckResult = pVariables.CheckEditVariant(Me.tBxName.Text)
@@ -470,9 +473,10 @@ Public Class BExSaveVariant
                 Else    ' => Overwrite a variant
                     If Me.cbxUserVariant.Checked Then  ' a new variant will be created
                         Trace.WriteLine("BExSaveVariant.cmdOk_Click-03-c")
-                        savePersonalVariant()
-                        RaiseEvent OkPressed(tBxName.Text, txtDescription.Text)
-                        lCloseForm = True
+                        If savePersonalVariant() Then
+                            RaiseEvent OkPressed(tBxName.Text, txtDescription.Text)
+                            lCloseForm = True
+                        End If
                     Else  ' the variant will be overwritten
                         Trace.WriteLine("BExSaveVariant.cmdOk_Click-03-d")
                         lCheckResult = pVariables.CheckEditVariant(Me.tBxName.Text)
@@ -492,9 +496,10 @@ Public Class BExSaveVariant
                 End If
             Else  ' no Variant Landscapes
                 Trace.WriteLine("BExSaveVariant.cmdOk_Click-03-e")
-                savePersonalVariant()
-                RaiseEvent OkPressed(tBxName.Text, txtDescription.Text)
-                lCloseForm = True
+                If savePersonalVariant() Then
+                    RaiseEvent OkPressed(tBxName.Text, txtDescription.Text)
+                    lCloseForm = True
+                End If
             End If
             ' The form closes only after a save. If authorization fails or a confirmation is
             ' declined, it stays open with the normal cursor restored.
@@ -593,6 +598,10 @@ Public Class BExSaveVariant
         ElseIf pExcludeListVisible Then
             pExcludeListVisible = False
             pnlVariables.Visible = False
+            For Each lOldControl As Control In New ArrayList(pnlVariables.Controls)
+                If Not lOldControl.Font Is pnlVariables.Font Then lOldControl.Font.Dispose()
+                lOldControl.Dispose()
+            Next
             pnlVariables.Controls.Clear()
             pnlVariables.RowCount = 1
             pnlVariables.ColumnCount = 2

@@ -5,6 +5,10 @@ Partial Class BExVarScreen
             If Not components Is Nothing Then
                 components.Dispose()
             End If
+            RemoveHandler AppDomain.CurrentDomain.UnhandledException, AddressOf ExHandlerAppDomainUnhandledException
+            RemoveHandler System.Windows.Forms.Application.ThreadException, AddressOf ExHandlerGuiUnhandledException
+            If Not pGraphics Is Nothing Then pGraphics.Dispose()
+            If Not pDummyBitmap Is Nothing Then pDummyBitmap.Dispose()
         End If
         MyBase.Dispose(disposing)
     End Sub

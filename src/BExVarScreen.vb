@@ -60,6 +60,7 @@ Public Class BExVarScreen
     Private pMessagePopup As com.sap.bi.et.analyzer.api.IBExMessagePopup
 
     Private pGraphics As Graphics
+    Private pDummyBitmap As Bitmap
 
     Private pVariantsInComboBox As ArrayList 'contains Variant instances
     Private pSaveVariantDialog As BExSaveVariant
@@ -185,8 +186,8 @@ Public Class BExVarScreen
         ' Text is measured on a 1x1 offscreen bitmap, so widths are available without a window
         ' handle. GetWidthForFontAndText needs it before updateKeyTextDisplay or updateValueTexts
         ' run.
-        Dim lDummyBitmap As New Bitmap(1, 1, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
-        pGraphics = Graphics.FromImage(lDummyBitmap)
+        pDummyBitmap = New Bitmap(1, 1, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+        pGraphics = Graphics.FromImage(pDummyBitmap)
     End Sub
     Public Sub New(ByVal iVariableContainer As com.sap.bi.et.analyzer.api.variables.BExVariables, ByVal iQueryVariable As DataTable)
         MyBase.New()
@@ -209,8 +210,8 @@ Public Class BExVarScreen
         pCurrentDefaultVariant = ""
         fillSortedVarsFromContainer()
         buildUiElements()
-        Dim lDummyBitmap As New Bitmap(1, 1, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
-        pGraphics = Graphics.FromImage(lDummyBitmap)
+        pDummyBitmap = New Bitmap(1, 1, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
+        pGraphics = Graphics.FromImage(pDummyBitmap)
         pQueryVariable = iQueryVariable
         iProcessCounter = 0
     End Sub
@@ -702,6 +703,14 @@ Public Class BExVarScreen
         pVariableDDWidth = pUsablePanelWidth - 12 - 199 - 1 - 10 - 202 - 12
         pVariableTextBoxWidth = pUsablePanelWidth - 460
 
+        ' Group boxes, name labels and value labels are made anew below; the input controls stay.
+        For lIndex As Integer = pnlVariables.Controls.Count - 1 To 0 Step -1
+            Dim lOldControl As Control = pnlVariables.Controls(lIndex)
+            If TypeOf lOldControl Is Label OrElse TypeOf lOldControl Is GroupBox Then
+                pListKeyTextControls.Remove(lOldControl)
+                lOldControl.Dispose()
+            End If
+        Next
         pnlVariables.Controls.Clear()
         For Each lCurrentVarA In pSortedVars.Values
             If lCurrentVarA.Personalized = com.sap.bi.et.analyzer.api.variables.BExVariable.VariablePersonalization.PERSONALIZATION_VARIABLE Or pVariables.Application.Properties.ShowPersVariables = True Then
@@ -1514,7 +1523,7 @@ Public Class BExVarScreen
                 Return lCount
             End If
         Next
-        Return lCount
+        Return -1
     End Function
 
     ''' <summary>
@@ -1781,9 +1790,12 @@ Public Class BExVarScreen
             If lDlgStatus = DialogResult.Abort Then
                 If TypeOf pSaveVariantDialog.Tag Is Exception Then
                     ' In a dialog, exceptions won't be caught. Tunnel this exception to the 1st level 
-                    Throw CType(pSaveVariantDialog.Tag, Exception)
+                    Dim lException As Exception = CType(pSaveVariantDialog.Tag, Exception)
+                    pSaveVariantDialog.Dispose()
+                    Throw lException
                 End If
             End If
+            pSaveVariantDialog.Dispose()
 
         Else
             updateVariantButtons()
@@ -1984,8 +1996,8 @@ Public Class BExVarScreen
                 ' Applying a variant shows all variables, personalized ones included. This form
                 ' never resets the property, so BuildScreen has to run after it.
                 pVariables.Application.Properties.ShowPersVariables = True
-                BuildScreen()
                 fillSortedVarsFromContainer()
+                BuildScreen()
                 updateKeyTextDisplay()
                 SetVarValuesToUi()
                 updateValueTexts()

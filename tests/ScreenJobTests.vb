@@ -108,6 +108,12 @@ Public Class ScreenJobTests
         lScreen.btnCancel.PerformClick()
         Assert.True(lScreen.IsDisposed)
         Assert.Equal(DialogResult.Cancel, lScreen.DialogResult)
+        ' A later unhandled exception of the program no longer reaches the closed screen.
+        Dim lIgnore As Threading.ThreadExceptionEventHandler = Sub(s, e) Return
+        AddHandler Application.ThreadException, lIgnore
+        Application.OnThreadException(New InvalidOperationException())
+        RemoveHandler Application.ThreadException, lIgnore
+        Assert.Null(lScreen.Tag)
         Assert.False(lVariables.Submitted)
         Assert.Equal("", Variable(lVariables, "ZV_TITLE").GetValueAsText(SELTPresentation.seltpresText))
         Assert.Equal("", Variable(New BExVariables(New BExApplication()), "ZV_TITLE").GetValueAsText(SELTPresentation.seltpresText))

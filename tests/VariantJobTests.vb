@@ -109,6 +109,7 @@ Public Class VariantJobTests
         Assert.Equal(lKey, lVariables.getDefaultVariant())
         Assert.Equal("ZV_TITLE,ZV_YEAR,ZV_COUNTRY,ZV_MATERIAL,ZV_COSTNODE,ZV_COSTHIER", Stored(lVariables, lKey))
         lScreen.btnSaveAs.PerformClick()
+        Assert.Equal(lKey, lScreen.cmbVariant.SelectedValue)
         lVariables.LoadVariants()
         Assert.Equal(4, lVariables.Variants.Count)
         lScreen.Close()
