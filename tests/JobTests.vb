@@ -3,11 +3,11 @@ Imports com.sap.bi.et.analyzer.api.variables
 Imports com.sap.bi.et.selector.api
 Imports com.sap.bi.et.selector.BExSelectorDialog
 
-''' <summary>One short test for each of jobs 1 and 2 of the variable screen, through the forms as a caller uses them.</summary>
+''' <summary>One short test each for opening the variable screen and for OK, through the forms as a caller uses them.</summary>
 Public Class JobTests
 
     <Fact>
-    Public Sub Job01_OpensWithVariablesGroupedByDataProviderInRankOrder()
+    Public Sub OpensWithVariablesGroupedByDataProviderInRankOrder()
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer())
         Assert.Equal({"Variables for All Providers", "DP_1 - Sales Analysis", "Variables for All Providers", "DP_2 - Sales Analysis by Cost Center"}, Groups(lScreen))
         Dim lLabels As List(Of String) = NameLabels(lScreen)
@@ -22,7 +22,7 @@ Public Class JobTests
     End Sub
 
     <Fact>
-    Public Sub Job02_OkSubmitsScreenValuesAndCloses()
+    Public Sub OkSubmitsScreenValuesAndCloses()
         Dim lVariables As BExVariables = NewContainer()
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         lScreen.pnlVariables.Controls.OfType(Of TextBox)().Single().Text = "Q4 report"

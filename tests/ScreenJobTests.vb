@@ -3,7 +3,7 @@ Imports com.sap.bi.et.analyzer.api.variables
 Imports com.sap.bi.et.selector.api
 Imports com.sap.bi.et.selector.BExSelectorDialog
 
-''' <summary>The screen's jobs 3 to 5 and 11 to 17, and the no-window case of job 1, through the forms.</summary>
+''' <summary>The screen's jobs other than variants, and the case with no window to show, through the forms.</summary>
 Public Class ScreenJobTests
 
 #Region "helpers"
@@ -69,7 +69,7 @@ Public Class ScreenJobTests
 #End Region
 
     <Fact>
-    Public Sub Job01_NoWindowWhenEveryVariableIsPersonalized()
+    Public Sub NoWindowWhenEveryVariableIsPersonalized()
         Dim lRows As String = ""
         For Each lValue As String In {"ZV_TITLE,,", "ZV_YEAR,0001,2023", "ZV_COUNTRY,,", "ZV_PRODGROUP,,", "ZV_MATERIAL,,", "ZV_COSTNODE,0002,ADMIN", "ZV_COSTHIER,,"}
             Dim lParts() As String = lValue.Split(","c)
@@ -81,7 +81,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job03_CheckRunsFrontendThenServerCheckAndRefreshesValuesAndTexts()
+    Public Sub CheckRunsFrontendThenServerCheckAndRefreshesValuesAndTexts()
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer())
         Dim lRows As New List(Of String)
         AnswerDialogs(ReadMessages(lRows), ReadMessages(lRows))
@@ -101,7 +101,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job04_CancelClosesAndSubmitsNothing()
+    Public Sub CancelClosesAndSubmitsNothing()
         Dim lVariables As BExVariables = NewContainer()
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Row(Of TextBox)(lScreen, "ZV_TITLE").Text = "Q4 report"
@@ -120,7 +120,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job05_DisplayModeFollowsDropDownAndFaceClickCycle()
+    Public Sub DisplayModeFollowsDropDownAndFaceClickCycle()
         Dim lVariables As BExVariables = NewContainer()
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Dim lCountry As SelUICtrlDDBox = Row(Of SelUICtrlDDBox)(lScreen, "ZV_COUNTRY")
@@ -147,7 +147,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job11_PersonalizeStoresOnServerAndRebuildsScreen()
+    Public Sub PersonalizeStoresOnServerAndRebuildsScreen()
         Dim lFile As String = StartSystem()
         Dim lScreen As BExVarScreen = OpenScreen(New BExVariables(New BExApplication()))
         Dim lPersonalize As Func(Of Boolean, Boolean, Action(Of Form)) =
@@ -197,7 +197,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job11_PersonalizeDisplayButtonCyclesTheListTexts()
+    Public Sub PersonalizeDisplayButtonCyclesTheListTexts()
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer())
         Dim lTexts As New List(Of String)
         AnswerDialogs(Sub(iForm As Form)
@@ -223,7 +223,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job12_MessagesDialogShowsIconByTypeClassNumberAndTextAndOkClears()
+    Public Sub MessagesDialogShowsIconByTypeClassNumberAndTextAndOkClears()
         NewContainer()
         Dim lMessages As New BExMessages
         Dim lNumber As Integer = 0
@@ -241,7 +241,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job12_DoubleClickWritesTheLongTextAndStartsTheBrowser()
+    Public Sub DoubleClickWritesTheLongTextAndStartsTheBrowser()
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer())
         Dim lBefore As String() = Directory.GetFiles(Path.GetTempPath(), "BExError_*.html")
         Dim lRows As New List(Of String)
@@ -279,7 +279,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job12_MessageLabelOpensThePopupForErrorsByItselfElseOnClick()
+    Public Sub MessageLabelOpensThePopupForErrorsByItselfElseOnClick()
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer({"700_ANA_01_VAR_MESS", "700_ANA_02_GLOB_VARIANTS", "ANA_VAR_MSG_COMP"}, {"PARENT_MODE=PRECALCULATION"}))
         Dim lRows As New List(Of String)
         ' A warning only (no variant can be saved in precalculation with two providers): the label, no popup.
@@ -303,7 +303,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job13_ValueHelpTakesTypedValuesAndTheDialogsChoice()
+    Public Sub ValueHelpTakesTypedValuesAndTheDialogsChoice()
         Dim lVariables As BExVariables = NewContainer()
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Dim lCountry As SelUICtrlDDBox = Row(Of SelUICtrlDDBox)(lScreen, "ZV_COUNTRY")
@@ -337,7 +337,7 @@ Public Class ScreenJobTests
     <Theory>
     <InlineData("ZV_COSTNODE", "Corporation;Sales;Sales North;Sales South;Administration and IT;Administration;Information Technology")>
     <InlineData("ZV_COSTHIER", "Standard Cost Center Hierarchy;Cost Centers by Region")>
-    Public Sub Job13_HierarchyVariablesOfferNodesOfTheActiveHierarchyOrHierarchies(ByVal iName As String, ByVal iOffered As String)
+    Public Sub HierarchyVariablesOfferNodesOfTheActiveHierarchyOrHierarchies(ByVal iName As String, ByVal iOffered As String)
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer())
         Dim lOffered As New List(Of String)
         AnswerDialogs(Sub(iForm As Form)
@@ -367,7 +367,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job14_MemberSetListSortsByDisplayModeOnClickAndOkSubmitsThePick()
+    Public Sub MemberSetListSortsByDisplayModeOnClickAndOkSubmitsThePick()
         Dim lVariables As BExVariables = NewContainer(Nothing, Nothing, "<MemberSet><VNAM>ZV_PRODGROUP</VNAM><KEY>MS_AAA</KEY><TEXT>Zero Stock</TEXT></MemberSet>")
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Dim lList As ComboBox = Row(Of ComboBox)(lScreen, "ZV_PRODGROUP")
@@ -385,7 +385,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job15_QueryTablePrefillsEmptySelectorsByNameOrDescriptionAndChecksAtLoad()
+    Public Sub QueryTablePrefillsEmptySelectorsByNameOrDescriptionAndChecksAtLoad()
         Dim lTable As DataTable = QueryTable("ZV_MATERIAL,I,BT,M-100,M-300,0MATERIAL", "Cost Center Hierarchy,I,EQ,CC_REGIONS,,0COSTCENTER", "Country,I,EQ,FR,,0COUNTRY")
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer(), lTable)
         ' The texts come from the check that ran by itself.
@@ -396,7 +396,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job16_CaptionsFromTheTextPoolElseEnglish()
+    Public Sub CaptionsFromTheTextPoolElseEnglish()
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer())
         Assert.Equal("Enter Values for Variables", lScreen.Text)
         Assert.Equal("Check values", lScreen.btnCheck.Text)
@@ -416,7 +416,7 @@ Public Class ScreenJobTests
     <InlineData("ZV_MATERIAL", SELTSelectorType.seltypMIXED, SELTMultiplicity.seltmultNONE, SELTMultiplicity.seltmultNONE, SELTMultiplicity.seltmultEQ, False)>
     <InlineData("ZV_COSTNODE", SELTSelectorType.seltypMIXED, SELTMultiplicity.seltmultEQ, SELTMultiplicity.seltmultEQ, SELTMultiplicity.seltmultNONE, False)>
     <InlineData("ZV_COSTHIER", SELTSelectorType.seltypHIERARCHY, SELTMultiplicity.seltmultEQ, SELTMultiplicity.seltmultNONE, SELTMultiplicity.seltmultNONE, False)>
-    Public Sub Job17_GetSelectorContextSetsMultiplicitiesPerParameterSelection(ByVal iName As String, ByVal iType As SELTSelectorType, ByVal iValues As SELTMultiplicity, ByVal iHier As SELTMultiplicity, ByVal iRanges As SELTMultiplicity, ByVal iExclude As Boolean)
+    Public Sub GetSelectorContextSetsMultiplicitiesPerParameterSelection(ByVal iName As String, ByVal iType As SELTSelectorType, ByVal iValues As SELTMultiplicity, ByVal iHier As SELTMultiplicity, ByVal iRanges As SELTMultiplicity, ByVal iExclude As Boolean)
         Dim lVariable As BExVariable = Variable(NewContainer(), iName)
         Dim lContext As SelContext = BExVarScreen.GetSelectorContext(lVariable)
         Assert.Equal({CInt(iType), CInt(iValues), CInt(iHier), CInt(iRanges)}, {CInt(lContext.SelectorType), CInt(lContext.SelectionObject.ValueMultiplicity), CInt(lContext.SelectionObject.HierMultiplicity), CInt(lContext.SelectionObject.RangeMultiplicity)})
@@ -427,7 +427,7 @@ Public Class ScreenJobTests
     End Sub
 
     <Fact>
-    Public Sub Job17_SelectionsAndVariableValuesConvertBothWays()
+    Public Sub SelectionsAndVariableValuesConvertBothWays()
         Dim lVariables As BExVariables = NewContainer()
         Dim lCountry As BExVariable = Variable(lVariables, "ZV_COUNTRY")
         Dim lSelections As ISelFullSelectedValues = New SelSelectedValues("0COUNTRY")

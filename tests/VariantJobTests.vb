@@ -2,7 +2,7 @@ Imports com.sap.bi.et.analyzer.api
 Imports com.sap.bi.et.analyzer.api.variables
 Imports com.sap.bi.et.selector.api
 
-''' <summary>The variant jobs of the screen (6 to 10, 18) and the variant store's rules, through the screen and its save dialog.</summary>
+''' <summary>The variant jobs of the screen and the variant store's rules, through the screen and its save dialog.</summary>
 Public Class VariantJobTests
 
     Private Const cEurope As String = "EUROPE_2024"
@@ -57,7 +57,7 @@ Public Class VariantJobTests
     <Theory>
     <InlineData(False)>
     <InlineData(True)>
-    Public Sub Job06_ChoosingVariantAppliesItsValuesAndShowsAllVariables(ByVal iImmediate As Boolean)
+    Public Sub ChoosingVariantAppliesItsValuesAndShowsAllVariables(ByVal iImmediate As Boolean)
         Dim lPersonalized As String = "<Personalization><USER>DEVELOPER</USER><VNAM>ZV_TITLE</VNAM><HANDLE>COMMON</HANDLE><SIGN>I</SIGN><OPT>EQ</OPT><LOW>Mine</LOW></Personalization>"
         Dim lVariables As BExVariables = NewContainer(If(iImmediate, {"700_ANA_02_GLOB_VARIANTS", "ANA_VARIANT_F4IMM"}, {"700_ANA_02_GLOB_VARIANTS"}), iExtraXml:=lPersonalized)
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
@@ -76,7 +76,7 @@ Public Class VariantJobTests
     <InlineData(True, True, "ZV_TITLE,ZV_YEAR,ZV_COUNTRY,ZV_PRODGROUP")>
     <InlineData(True, False, "ZV_TITLE,ZV_YEAR,ZV_COUNTRY,ZV_PRODGROUP,ZV_MATERIAL,ZV_COSTNODE,ZV_COSTHIER")>
     <InlineData(False, False, "ZV_TITLE,ZV_YEAR,ZV_COUNTRY,ZV_PRODGROUP,ZV_MATERIAL,ZV_COSTNODE,ZV_COSTHIER")>
-    Public Sub Job07_SaveOverwritesSelectedVariantAfterConfirmation(ByVal iGlobal As Boolean, ByVal iEnhanced As Boolean, ByVal iStored As String)
+    Public Sub SaveOverwritesSelectedVariantAfterConfirmation(ByVal iGlobal As Boolean, ByVal iEnhanced As Boolean, ByVal iStored As String)
         Dim lVariables As BExVariables = NewContainer(If(iEnhanced, sEnhanced, If(iGlobal, sGlobal, {"700_ANA_01_VAR_MESS"})))
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Choose(lScreen, cEurope)
@@ -93,7 +93,7 @@ Public Class VariantJobTests
     End Sub
 
     <Fact>
-    Public Sub Job08_SaveAsPersonalVariantWithDefaultAndExclusion()
+    Public Sub SaveAsPersonalVariantWithDefaultAndExclusion()
         Dim lVariables As BExVariables = NewContainer()
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Dim lLog As New List(Of Object)
@@ -116,7 +116,7 @@ Public Class VariantJobTests
     End Sub
 
     <Fact>
-    Public Sub Job08_SaveAsGlobalVariantStoresUpperCaseKeyAndAsksBeforeOverwriting()
+    Public Sub SaveAsGlobalVariantStoresUpperCaseKeyAndAsksBeforeOverwriting()
         Dim lVariables As BExVariables = NewContainer()
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Dim lLog As New List(Of Object)
@@ -155,7 +155,7 @@ Public Class VariantJobTests
     End Sub
 
     <Fact>
-    Public Sub Job09_DeleteRemovesSelectedVariantOnlyAfterYes()
+    Public Sub DeleteRemovesSelectedVariantOnlyAfterYes()
         Dim lVariables As BExVariables = NewContainer()
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Choose(lScreen, cEurope)
@@ -170,7 +170,7 @@ Public Class VariantJobTests
     End Sub
 
     <Fact>
-    Public Sub Job10_PropertiesEditSelectedVariantWithFixedKey()
+    Public Sub PropertiesEditSelectedVariantWithFixedKey()
         Dim lVariables As BExVariables = NewContainer(iExtraXml:="<DefaultVariant><USER>DEVELOPER</USER><KEY>EUROPE_2024</KEY></DefaultVariant>")
         Dim lScreen As BExVarScreen = OpenScreen(lVariables)
         Choose(lScreen, cEurope)
@@ -204,7 +204,7 @@ Public Class VariantJobTests
     <InlineData("WORKBOOK", "DP_1", True, "No variants possible, because workbook has not yet been saved to server")>
     <InlineData("DATAPROVIDER", "", False, "No variants possible, because no Dataprovider is selected as parent object")>
     <InlineData("DATAPROVIDER", "DP_1", True, "No variants possible, because DP_1 has not assigned an object")>
-    Public Sub Job18_NoVariantsPossibleShowsWhyAndRefusesSaving(ByVal iParentType As String, ByVal iParentValue As String, ByVal iCompact As Boolean, ByVal iWhy As String)
+    Public Sub NoVariantsPossibleShowsWhyAndRefusesSaving(ByVal iParentType As String, ByVal iParentValue As String, ByVal iCompact As Boolean, ByVal iWhy As String)
         Dim lSwitches() As String = If(iCompact, {"700_ANA_01_VAR_MESS", "700_ANA_02_GLOB_VARIANTS", "ANA_VAR_MSG_COMP"}, sGlobal)
         Dim lScreen As BExVarScreen = OpenScreen(NewContainer(lSwitches, {"VARIANTS_POSSIBLE=", "PARENT_TYPE=" & iParentType, "PARENT_VALUE=" & iParentValue}))
         Assert.Equal(iWhy, lScreen.cmbVariant.Text)
