@@ -31,7 +31,7 @@ Partial Class BExVarPersonalize
     Friend WithEvents ltvAvailableVariables As System.Windows.Forms.ListView
     Friend WithEvents clhAvailVarDesc As System.Windows.Forms.ColumnHeader
     Friend WithEvents clhAvailSelections As System.Windows.Forms.ColumnHeader
-    Friend WithEvents BExTechTextDisplay2 As BExTechTextDisplay
+    Friend WithEvents ctlDisplayMode As BExTechTextDisplay
 
     'NOTE: The following procedure is required by the Windows Form Designer
     'It can be modified using the Windows Form Designer.
@@ -56,7 +56,7 @@ Partial Class BExVarPersonalize
         Me.clhAvailSelections = New System.Windows.Forms.ColumnHeader
         Me.btnMoveRight = New System.Windows.Forms.Button
         Me.btnMoveLeft = New System.Windows.Forms.Button
-        Me.BExTechTextDisplay2 = New BExTechTextDisplay
+        Me.ctlDisplayMode = New BExTechTextDisplay
         Me.SuspendLayout()
         '
         'lblPersonalize
@@ -193,13 +193,13 @@ Partial Class BExVarPersonalize
         Me.btnMoveLeft.TabIndex = 3
         Me.btnMoveLeft.TextAlign = System.Drawing.ContentAlignment.MiddleRight
         '
-        'BExTechTextDisplay2
+        'ctlDisplayMode
         '
-        Me.BExTechTextDisplay2.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
-        Me.BExTechTextDisplay2.Location = New System.Drawing.Point(544, 8)
-        Me.BExTechTextDisplay2.Name = "BExTechTextDisplay2"
-        Me.BExTechTextDisplay2.Size = New System.Drawing.Size(48, 32)
-        Me.BExTechTextDisplay2.TabIndex = 9
+        Me.ctlDisplayMode.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
+        Me.ctlDisplayMode.Location = New System.Drawing.Point(544, 8)
+        Me.ctlDisplayMode.Name = "ctlDisplayMode"
+        Me.ctlDisplayMode.Size = New System.Drawing.Size(48, 32)
+        Me.ctlDisplayMode.TabIndex = 9
         '
         'BExVarPersonalize
         '
@@ -209,7 +209,7 @@ Partial Class BExVarPersonalize
         Me.ClientSize = New System.Drawing.Size(602, 392)
         Me.Controls.Add(Me.btnMoveLeft)
         Me.Controls.Add(Me.btnMoveRight)
-        Me.Controls.Add(Me.BExTechTextDisplay2)
+        Me.Controls.Add(Me.ctlDisplayMode)
         Me.Controls.Add(Me.chkShowInVarScreen)
         Me.Controls.Add(Me.cmdCancel)
         Me.Controls.Add(Me.cmdOk)

@@ -44,11 +44,11 @@ Public NotInheritable Class BExVarPersonalize
                     availItem.Tag = pSelections(var)
                     ' Member-set variables have no entry in the table; their tag is built from the
                     ' variable's current values like a personalized item's.
-                    If availItem.Tag Is Nothing Then availItem.Tag = SetNewTag(var)
+                    If availItem.Tag Is Nothing Then availItem.Tag = CreateTag(var)
                     ltvAvailableVariables.Items.AddRange(New ListViewItem() {availItem})
                 Else
                     Dim persItem As ListViewItem = New ListViewItem(New String() {var.Text, var.GetValueAsText(SELTPresentation.TEXT)})
-                    persItem.Tag = SetNewTag(var)
+                    persItem.Tag = CreateTag(var)
                     ltvPersonalizedVariables.Items.AddRange(New ListViewItem() {persItem})
                 End If
             Next
@@ -63,31 +63,31 @@ Public NotInheritable Class BExVarPersonalize
     End Sub
 
     Private Sub BExVarPersonalize_Resize(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Resize
-        ' Gets the size of the client area    
-        Dim anyInt32 As Int32 = Me.ClientSize.Width
-        ' As all the objects have to be equidistant to the form border so also to the center  
-        ' so calculate half of Int32 as halfInt32 = anyInt32 * 0.45
-        Dim ihalfInt32 As Int32 = CInt(Math.Floor(anyInt32 * 0.45))
+        ' Gets the width of the client area
+        Dim clientWidth As Int32 = Me.ClientSize.Width
+        ' As all the objects have to be equidistant to the form border and so also to the center,
+        ' each list takes 45 per cent of the client width.
+        Dim listWidth As Int32 = CInt(Math.Floor(clientWidth * 0.45))
         ' Assign first listview location and size #
-        Dim ListViewLocation As Point = ltvAvailableVariables.Location
-        ListViewLocation.X = 8
-        ltvAvailableVariables.Location = ListViewLocation
-        ltvAvailableVariables.Width = ihalfInt32
+        Dim controlLocation As Point = ltvAvailableVariables.Location
+        controlLocation.X = 8
+        ltvAvailableVariables.Location = controlLocation
+        ltvAvailableVariables.Width = listWidth
         ' Assign second listview location and size #
-        ListViewLocation = ltvPersonalizedVariables.Location
+        controlLocation = ltvPersonalizedVariables.Location
         ' Keeps the right list 8 px from the right border, mirroring the left list.
-        Dim rightSideX As Int32 = anyInt32 - 8 - ihalfInt32
-        ListViewLocation.X = rightSideX
-        ltvPersonalizedVariables.Location = ListViewLocation
-        ltvPersonalizedVariables.Width = ihalfInt32
+        Dim rightSideX As Int32 = clientWidth - 8 - listWidth
+        controlLocation.X = rightSideX
+        ltvPersonalizedVariables.Location = controlLocation
+        ltvPersonalizedVariables.Width = listWidth
         ' Assign label "Personalized variables" location #
-        ListViewLocation = lblPersonalizedVariables.Location
-        ListViewLocation.X = rightSideX
-        lblPersonalizedVariables.Location = ListViewLocation
+        controlLocation = lblPersonalizedVariables.Location
+        controlLocation.X = rightSideX
+        lblPersonalizedVariables.Location = controlLocation
         ' Assign button "Modify selections..." location #
-        ListViewLocation = cmdModifySelections.Location
-        ListViewLocation.X = rightSideX
-        cmdModifySelections.Location = ListViewLocation
+        controlLocation = cmdModifySelections.Location
+        controlLocation.X = rightSideX
+        cmdModifySelections.Location = controlLocation
     End Sub
 
     Private Sub cmdHelp_Click(ByVal sender As Object, ByVal e As EventArgs)
@@ -113,12 +113,6 @@ Public NotInheritable Class BExVarPersonalize
 
     Private Sub cmdModifySelections_Click(ByVal iSender As Object, ByVal iEventArgs As EventArgs) Handles cmdModifySelections.Click
         actionStart()
-        Select Case pDisplayMode
-            Case BExTechTextDisplay.DisplayMode.Text
-            Case BExTechTextDisplay.DisplayMode.Key
-            Case BExTechTextDisplay.DisplayMode.TextKey
-            Case BExTechTextDisplay.DisplayMode.KeyText
-        End Select
         If ltvPersonalizedVariables.SelectedItems.Count > 0 Then
             Dim persVarSel As VariableSelections = CType(ltvPersonalizedVariables.SelectedItems(0).Tag, VariableSelections)
             ' List and hierarchy selections never open the selector, matching the rule that
@@ -147,7 +141,7 @@ Public NotInheritable Class BExVarPersonalize
     End Sub
 
     Private Sub cmdOk_Click(ByVal iSender As Object, ByVal iEventArgs As EventArgs) Handles cmdOk.Click
-        Dim delList As ArrayList = New ArrayList
+        Dim persNames As ArrayList = New ArrayList
         Dim varSel As VariableSelections
 
         actionStart()
@@ -173,12 +167,12 @@ Public NotInheritable Class BExVarPersonalize
                 End If
                 ' Every personalized item is collected, edited or not, and all are personalized in
                 ' one call.
-                delList.Add(var.Name)
+                persNames.Add(var.Name)
             Next
-            If delList.Count > 0 Then
+            If persNames.Count > 0 Then
                 ' PersonalizeVariable returns a container that replaces pVariables. The deletions
                 ' below must run against that new container.
-                pVariables = pVariables.PersonalizeVariable(delList)
+                pVariables = pVariables.PersonalizeVariable(persNames)
             End If
             For Each item In ltvAvailableVariables.Items
                 varSel = CType(item.Tag, VariableSelections)
@@ -203,9 +197,9 @@ Public NotInheritable Class BExVarPersonalize
             Me.DialogResult = DialogResult.OK
             Me.Close()
             actionEnd()
-        Catch bexception As Exception
-            Trace.WriteLine("Error occured at BexVarPersonalize.cmdOk: " & bexception.ToString())
-            Tag = bexception
+        Catch ex As Exception
+            Trace.WriteLine("Error occured at BexVarPersonalize.cmdOk: " & ex.ToString())
+            Tag = ex
             Me.DialogResult = DialogResult.Abort
         End Try
     End Sub
@@ -339,7 +333,6 @@ Public NotInheritable Class BExVarPersonalize
 
     Private Sub MoveLeft()
         If ltvPersonalizedVariables.SelectedItems.Count <> 0 Then
-            Dim persVarSel As VariableSelections = CType(ltvPersonalizedVariables.SelectedItems(0).Tag, VariableSelections)
             Dim availItem As ListViewItem = New ListViewItem(New String() {ltvPersonalizedVariables.SelectedItems(0).SubItems(0).Text, ltvPersonalizedVariables.SelectedItems(0).SubItems(1).Text})
             availItem.Tag = ltvPersonalizedVariables.SelectedItems(0).Tag
             ltvAvailableVariables.Items.AddRange(New ListViewItem() {availItem})
@@ -362,18 +355,18 @@ Public NotInheritable Class BExVarPersonalize
     End Sub
 
     Private Sub MoveRight()
-        Dim existItem As listviewItem = Nothing
-        Dim persItem As listviewItem = Nothing
+        Dim existItem As ListViewItem = Nothing
+        Dim persItem As ListViewItem = Nothing
         Dim existVarIndex As Int32 = -1
         If ltvAvailableVariables.SelectedItems.Count <> 0 Then
-            Dim persVarSel As VariableSelections = CType(ltvAvailableVariables.SelectedItems(0).Tag, VariableSelections)
-            Dim pers1VarSel As VariableSelections   'for loop
-            Dim var As BExVariable = persVarSel.Variable
+            Dim availVarSel As VariableSelections = CType(ltvAvailableVariables.SelectedItems(0).Tag, VariableSelections)
+            Dim existVarSel As VariableSelections   'for loop
+            Dim var As BExVariable = availVarSel.Variable
 
             'Check for existing personalized variable of the same name, remove it if it exists
             For i As Int32 = 0 To ltvPersonalizedVariables.Items.Count - 1
-                pers1VarSel = CType(ltvPersonalizedVariables.Items(i).Tag, VariableSelections)
-                If pers1VarSel.Variable.Name.Equals(var.Name) Then
+                existVarSel = CType(ltvPersonalizedVariables.Items(i).Tag, VariableSelections)
+                If existVarSel.Variable.Name.Equals(var.Name) Then
                     existVarIndex = i
                     Exit For
                 End If
@@ -407,7 +400,7 @@ Public NotInheritable Class BExVarPersonalize
             ' The displaced entry is added only after the available list's selection was adjusted,
             ' so it does not shift the clamped index.
             If existVarIndex >= 0 Then
-                ltvAvailableVariables.Items.AddRange(New listviewItem() {existItem})
+                ltvAvailableVariables.Items.AddRange(New ListViewItem() {existItem})
             End If
 
         End If
@@ -425,7 +418,7 @@ Public NotInheritable Class BExVarPersonalize
         MoveLeft()
     End Sub
 
-    Private Sub SetDisplayMode1(ByVal iMode As BExTechTextDisplay.DisplayMode) Handles BExTechTextDisplay2.DisplayModeChanged
+    Private Sub SetDisplayMode(ByVal iMode As BExTechTextDisplay.DisplayMode) Handles ctlDisplayMode.DisplayModeChanged
         pDisplayMode = iMode
         SetTechnicalNames()
     End Sub
@@ -498,7 +491,7 @@ Public NotInheritable Class BExVarPersonalize
     ''' the same LowInt/HighInt. selChanged stays False, so display and save keep using the
     ''' variable's own values until edited.
     ''' </summary>
-    Private Function SetNewTag(ByVal iVariable As BExVariable) As VariableSelections
+    Private Function CreateTag(ByVal iVariable As BExVariable) As VariableSelections
         Dim selVal As ISelFullSelectedValue
         Dim selValues As Selector.api.ISelFullSelectedValues = New SelSelectedValues("dummy")
 
@@ -533,9 +526,9 @@ Public NotInheritable Class BExVarPersonalize
         btnMoveLeft.AccessibleDescription = BExVariableTexts.MovePersonalizedVariableToAvailableVariableCollection
         btnMoveLeft.AccessibleName = BExVariableTexts.MovePersonalizedVariableToAvailableVariableCollection
 
-        ttpPersonalizeVariables.SetToolTip(BExTechTextDisplay2, BExVariableTexts.DisplayTechnicalNamesAndDescriptions)
-        BExTechTextDisplay2.AccessibleDescription = BExVariableTexts.DisplayTechnicalNamesAndDescriptions
-        BExTechTextDisplay2.AccessibleName = BExVariableTexts.DisplayTechnicalNamesAndDescriptions
+        ttpPersonalizeVariables.SetToolTip(ctlDisplayMode, BExVariableTexts.DisplayTechnicalNamesAndDescriptions)
+        ctlDisplayMode.AccessibleDescription = BExVariableTexts.DisplayTechnicalNamesAndDescriptions
+        ctlDisplayMode.AccessibleName = BExVariableTexts.DisplayTechnicalNamesAndDescriptions
     End Sub
 
     Private Sub SetTechnicalNames()

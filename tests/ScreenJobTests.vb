@@ -202,7 +202,7 @@ Public Class ScreenJobTests
         Dim lTexts As New List(Of String)
         AnswerDialogs(Sub(iForm As Form)
                           Dim lDialog As BExVarPersonalize = CType(iForm, BExVarPersonalize)
-                          Dim lButton As BExTechTextDisplay = lDialog.BExTechTextDisplay2
+                          Dim lButton As BExTechTextDisplay = lDialog.ctlDisplayMode
                           Dim lRecord As Action = Sub()
                                                       Dim lItem As ListViewItem = lDialog.ltvAvailableVariables.Items.Cast(Of ListViewItem)().First(Function(i) CType(i.Tag, BExVarPersonalize.VariableSelections).Variable.Name = "ZV_COUNTRY")
                                                       lTexts.Add(lItem.SubItems(0).Text & "|" & lItem.SubItems(1).Text)
