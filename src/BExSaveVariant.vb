@@ -231,9 +231,9 @@ Public Class BExSaveVariant
         Const ONE_COLUMNS As Integer = 1
         Const CHECKED_DEFAULT As Boolean = False
 
-        Dim iRowCount As Integer
+        Dim lRowIndex As Integer
 
-        Dim replicateMember As Boolean
+        Dim lProviderAlreadyListed As Boolean
 
         pnlVariables.Controls.Clear()
         ' Three columns (provider, variable, checkbox) and one header row in row 0 above one row
@@ -242,25 +242,25 @@ Public Class BExSaveVariant
         pnlVariables.RowCount = pVariables.Count + ONE_COLUMNS
 
         ' Codes For Header Part
-        iRowCount = 0
+        lRowIndex = 0
 
         Dim DataProviderNameLabel As Label = New Label
         DataProviderNameLabel.Text = BExVariableTexts.DataProviderName
         DataProviderNameLabel.AutoSize = True
         DataProviderNameLabel.Font = New Font("Microsoft Sans Serif", 8.25!, FontStyle.Underline, GraphicsUnit.Point, Byte.MinValue)
-        pnlVariables.Controls.Add(DataProviderNameLabel, 0, iRowCount)
+        pnlVariables.Controls.Add(DataProviderNameLabel, 0, lRowIndex)
 
         Dim VariableNameLabel As Label = New Label
         VariableNameLabel.Text = BExVariableTexts.VariableName
         VariableNameLabel.AutoSize = True
         VariableNameLabel.Font = New Font("Microsoft Sans Serif", 8.25!, FontStyle.Underline, GraphicsUnit.Point, Byte.MinValue)
-        pnlVariables.Controls.Add(VariableNameLabel, 1, iRowCount)
+        pnlVariables.Controls.Add(VariableNameLabel, 1, lRowIndex)
 
         Dim ExcludeValueLabel As Label = New Label
         ExcludeValueLabel.Text = BExVariableTexts.ExcludeValue
         ExcludeValueLabel.AutoSize = True
         ExcludeValueLabel.Font = New Font("Microsoft Sans Serif", 8.25!, FontStyle.Underline, GraphicsUnit.Point, Byte.MinValue)
-        pnlVariables.Controls.Add(ExcludeValueLabel, 2, iRowCount)
+        pnlVariables.Controls.Add(ExcludeValueLabel, TWO_COLUMNS, lRowIndex)
 
         For Each lVariable As variables.BExVariable In pSortedVariablesList.Values
 
@@ -268,23 +268,23 @@ Public Class BExSaveVariant
             ' label Name.
             Dim lDataProvider As BExDataProvider = pVarScreen.getDataProvider(lVariable.Handle)
 
-            iRowCount = iRowCount + 1
+            lRowIndex = lRowIndex + 1
             pnlVariables.RowStyles.Add(New RowStyle(SizeType.AutoSize))
 
             Dim lDataProviderNameLabel As Label = New Label()
-            Dim lVarId As bi.et.analyzer.api.variables.BExVariables.VariableDetails
+            Dim lVarId As BExVariables.VariableDetails
 
             If lDataProvider Is Nothing Then
-                replicateMember = False
+                lProviderAlreadyListed = False
                 For Each lKey As Object In pVariantSelection.Keys
-                    Dim lVarID2 As bi.et.analyzer.api.variables.BExVariables.VariableDetails = DirectCast(lKey, bi.et.analyzer.api.variables.BExVariables.VariableDetails)
-                    If lVarID2.DataProviderName = BExVariableTexts.CommonVariables Then replicateMember = True
+                    Dim lListedVariable As BExVariables.VariableDetails = DirectCast(lKey, BExVariables.VariableDetails)
+                    If lListedVariable.DataProviderName = BExVariableTexts.CommonVariables Then lProviderAlreadyListed = True
                 Next
 
                 ' pVariantSelection already holds the rows added earlier in this loop. Only the
                 ' first row of each provider group shows the group name, and later rows get an
                 ' empty label.
-                If Not replicateMember Then
+                If Not lProviderAlreadyListed Then
                     lDataProviderNameLabel.Text = BExVariableTexts.CommonVariables
                 Else
                     lDataProviderNameLabel.Text = Nothing
@@ -292,12 +292,12 @@ Public Class BExSaveVariant
                 lDataProviderNameLabel.Name = ""
                 lVarId.DataProviderName = BExVariableTexts.CommonVariables
             Else
-                replicateMember = False
+                lProviderAlreadyListed = False
                 For Each lKey As Object In pVariantSelection.Keys
-                    Dim lVarID2 As bi.et.analyzer.api.variables.BExVariables.VariableDetails = DirectCast(lKey, bi.et.analyzer.api.variables.BExVariables.VariableDetails)
-                    If lVarID2.DataProviderName = lDataProvider.Name Then replicateMember = True
+                    Dim lListedVariable As BExVariables.VariableDetails = DirectCast(lKey, BExVariables.VariableDetails)
+                    If lListedVariable.DataProviderName = lDataProvider.Name Then lProviderAlreadyListed = True
                 Next
-                If Not replicateMember Then
+                If Not lProviderAlreadyListed Then
                     lDataProviderNameLabel.Text = lDataProvider.Name
                 Else
                     lDataProviderNameLabel.Text = Nothing
@@ -309,7 +309,7 @@ Public Class BExSaveVariant
             lDataProviderNameLabel.AutoSize = True
             lDataProviderNameLabel.Anchor = AnchorStyles.Left Or AnchorStyles.Bottom
 
-            pnlVariables.Controls.Add(lDataProviderNameLabel, 0, iRowCount)
+            pnlVariables.Controls.Add(lDataProviderNameLabel, 0, lRowIndex)
 
             Dim lVariableNameLabel As Label = New Label()
             lVariableNameLabel.Text = lVariable.Text
@@ -317,19 +317,19 @@ Public Class BExSaveVariant
             lVariableNameLabel.AutoSize = True
             lVariableNameLabel.Anchor = AnchorStyles.Left Or AnchorStyles.Bottom
 
-            pnlVariables.Controls.Add(lVariableNameLabel, 1, iRowCount)
+            pnlVariables.Controls.Add(lVariableNameLabel, 1, lRowIndex)
 
             Dim lCheckBox As New CheckBox
             lCheckBox.Checked = CHECKED_DEFAULT
             lCheckBox.Name = lVariable.Name
             lCheckBox.CheckAlign = ContentAlignment.BottomCenter
-            pnlVariables.Controls.Add(lCheckBox, TWO_COLUMNS, iRowCount)
+            pnlVariables.Controls.Add(lCheckBox, TWO_COLUMNS, lRowIndex)
             ' TableLayoutPanelCellPosition takes (column, row), but here the row goes into Column
-            ' and 2 into Row. ComboBoxes_CheckedChanged reads the tag back with the same swap, so
+            ' and 2 into Row. CheckBoxes_CheckedChanged reads the tag back with the same swap, so
             ' both places must change together.
-            Dim lCheckBoxPosition As TableLayoutPanelCellPosition = New TableLayoutPanelCellPosition(iRowCount, TWO_COLUMNS)
+            Dim lCheckBoxPosition As TableLayoutPanelCellPosition = New TableLayoutPanelCellPosition(lRowIndex, TWO_COLUMNS)
             lCheckBox.Tag = lCheckBoxPosition
-            AddHandler lCheckBox.CheckedChanged, AddressOf ComboBoxes_CheckedChanged
+            AddHandler lCheckBox.CheckedChanged, AddressOf CheckBoxes_CheckedChanged
 
             lVarId.VariableName = lVariable.Name
 
@@ -349,11 +349,11 @@ Public Class BExSaveVariant
     ''' A variable found in the stored variant is shown unchecked. Any other variable is shown
     ''' checked, meaning excluded.
     ''' </summary>
-    Private Function GetSelection(ByVal iVariableDetails As bi.et.analyzer.api.variables.BExVariables.VariableDetails) As Boolean
+    Private Function GetSelection(ByVal iVariableDetails As BExVariables.VariableDetails) As Boolean
         Const VARIABLE_NOT_EXCLUDED As Boolean = False
         Const CHECKBOX_UNCHECKED As Boolean = False
 
-        Dim lCurrentVariable As bi.et.analyzer.api.variables.BExVariables.VariableDetails
+        Dim lCurrentVariable As BExVariables.VariableDetails
 
         If pVariant.Contains(iVariableDetails) Then
             Return CHECKBOX_UNCHECKED
@@ -373,7 +373,7 @@ Public Class BExSaveVariant
             End If
             ' Without melting, a stored entry with an empty provider name matches a variable of
             ' the same name from any data provider.
-            For Each lVariable As bi.et.analyzer.api.variables.BExVariables.VariableDetails In pVariant
+            For Each lVariable As BExVariables.VariableDetails In pVariant
                 lCurrentVariable = lVariable
                 If lCurrentVariable.DataProviderName = "" Then
                     If lCurrentVariable.VariableName = iVariableDetails.VariableName Then
@@ -392,8 +392,7 @@ Public Class BExSaveVariant
     ''' </summary>
     Friend Function CreateExcludeVariablesList() As ArrayList
         Dim lResult As ArrayList = New ArrayList
-        Dim lListOfExcludedVariables As ArrayList = New ArrayList
-        For Each lVariable As bi.et.analyzer.api.variables.BExVariables.VariableDetails In pVariantSelection.Keys
+        For Each lVariable As BExVariables.VariableDetails In pVariantSelection.Keys
             If pVariantSelection.Item(lVariable) Then
                 ' A saved variant stores common variables with an empty data provider name. The
                 ' CommonVariables text is used only for display and for keys in pVariantSelection.
@@ -542,31 +541,31 @@ Public Class BExSaveVariant
     End Sub
 
 
-    Private Sub ComboBoxes_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub CheckBoxes_CheckedChanged(ByVal sender As Object, ByVal e As EventArgs)
 
-        Dim lParentCheckbox As CheckBox = CType(sender, CheckBox)
+        Dim lCheckBox As CheckBox = CType(sender, CheckBox)
         Dim lVariableName As String
         Dim lColumn As Integer
-        Dim lNameOfParent As String
+        Dim lDataProviderName As String
 
         ' Only checkboxes created by InitializeVariablesPanel carry a cell position tag.
-        If Not lParentCheckbox.Tag Is Nothing AndAlso TypeOf lParentCheckbox.Tag Is TableLayoutPanelCellPosition Then
-            lVariableName = lParentCheckbox.Name
-            Dim lCheckBoxPosition As TableLayoutPanelCellPosition = CType(lParentCheckbox.Tag, TableLayoutPanelCellPosition)
+        If Not lCheckBox.Tag Is Nothing AndAlso TypeOf lCheckBox.Tag Is TableLayoutPanelCellPosition Then
+            lVariableName = lCheckBox.Name
+            Dim lCheckBoxPosition As TableLayoutPanelCellPosition = CType(lCheckBox.Tag, TableLayoutPanelCellPosition)
             lColumn = lCheckBoxPosition.Row
             ' With the swapped tag, lColumn - 2 is 0 and Column is the row. This fetches the data
             ' provider label in the checkbox's own row, whose Name is the provider name even when
             ' its Text is blank.
-            lNameOfParent = pnlVariables.GetControlFromPosition(lColumn - 2, lCheckBoxPosition.Column).Name
+            lDataProviderName = pnlVariables.GetControlFromPosition(lColumn - 2, lCheckBoxPosition.Column).Name
             For Each lVariableDetail As BExVariables.VariableDetails In pVariantSelection.Keys
                 ' Common-variable rows have a label Name of "", while their keys carry the
                 ' CommonVariables text. Mapping "" here lets them match.
-                If lNameOfParent = "" Then lNameOfParent = BExVariableTexts.CommonVariables
-                If lVariableDetail.VariableName = lVariableName And lVariableDetail.DataProviderName = lNameOfParent Then
+                If lDataProviderName = "" Then lDataProviderName = BExVariableTexts.CommonVariables
+                If lVariableDetail.VariableName = lVariableName And lVariableDetail.DataProviderName = lDataProviderName Then
                     ' Setting a Hashtable item changes its version, so the enumeration over Keys
                     ' cannot continue. Exit For right after the write keeps the loop from going
                     ' on.
-                    pVariantSelection.Item(lVariableDetail) = lParentCheckbox.Checked
+                    pVariantSelection.Item(lVariableDetail) = lCheckBox.Checked
                     Exit For
                 End If
             Next
