@@ -1,10 +1,7 @@
 #Region "Imports"
 
-Imports System
 Imports System.ComponentModel
-Imports System.Drawing
 Imports System.IO
-Imports System.Windows.Forms
 Imports com.sap.bi.et.analyzer.api
 Imports com.sap.bi.et.common
 Imports com.sap.bi.et.communication
@@ -132,7 +129,7 @@ Public Class BExServerError
         End If
     End Sub
 
-    Private Sub ListView1_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstErrors.DoubleClick
+    Private Sub lstErrors_DoubleClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles lstErrors.DoubleClick
         ' MultiSelect is off, so at most one row is selected.
         If lstErrors.SelectedItems.Count > 0 AndAlso Not (lstErrors.SelectedItems(0) Is Nothing) Then
             Dim lLink As String = BExServerError.GetLongText(CType(lstErrors.SelectedItems(0).Tag, BExMessage))
