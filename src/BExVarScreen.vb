@@ -75,7 +75,7 @@ Public Class BExVarScreen
     ''' 0 at start, 1 once the query table filled a selector, 2 after the automatic check in Load.
     ''' Only values below 2 allow the table fallback.
     ''' </summary>
-    Private iProcessCounter As Integer
+    Private pProcessCounter As Integer
 #Region " VariantInComboBox"
     Public Class VariantInComboBox
         Implements IComparable
@@ -163,9 +163,7 @@ Public Class BExVarScreen
         ' Every unhandled exception, on the UI thread or any other, ends this dialog with Abort
         ' and leaves the exception in Tag. A caller can then rethrow it, as this class does for
         ' BexVarPersonalize and BexSaveVariant.
-        Dim lAppDomain As AppDomain
-        lAppDomain = AppDomain.CurrentDomain()
-        AddHandler lAppDomain.UnhandledException, AddressOf ExHandlerAppDomainUnhandledException
+        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf ExHandlerAppDomainUnhandledException
         AddHandler System.Windows.Forms.Application.ThreadException, AddressOf ExHandlerGuiUnhandledException
         InitTexts()
         pVariables = iVariableContainer
@@ -193,9 +191,7 @@ Public Class BExVarScreen
         MyBase.New()
         'This call is required by the Windows Form Designer.
         InitializeComponent()
-        Dim lAppDomain As AppDomain
-        lAppDomain = AppDomain.CurrentDomain()
-        AddHandler lAppDomain.UnhandledException, AddressOf ExHandlerAppDomainUnhandledException
+        AddHandler AppDomain.CurrentDomain.UnhandledException, AddressOf ExHandlerAppDomainUnhandledException
         AddHandler System.Windows.Forms.Application.ThreadException, AddressOf ExHandlerGuiUnhandledException
         InitTexts()
         pVariables = iVariableContainer
@@ -213,7 +209,7 @@ Public Class BExVarScreen
         pDummyBitmap = New Bitmap(1, 1, System.Drawing.Imaging.PixelFormat.Format32bppArgb)
         pGraphics = Graphics.FromImage(pDummyBitmap)
         pQueryVariable = iQueryVariable
-        iProcessCounter = 0
+        pProcessCounter = 0
     End Sub
 
 #End Region
@@ -379,7 +375,6 @@ Public Class BExVarScreen
             lValue.Sign = "I"
             lValue.VarID = iVariable.Name
             lValue.VarHandle = iVariable.Handle
-            lValue.HighInt = ""
             iVariable.VariableValues.AddValue(lValue)
         End If
 
@@ -444,10 +439,10 @@ Public Class BExVarScreen
 
     Public Shared Sub GetSelectorSelectionFromQueryVariable(ByVal iVariable As com.sap.bi.et.analyzer.api.variables.BExVariable, _
                     ByRef iSelections As com.sap.bi.et.selector.api.ISelFullSelectedValues, _
-                    ByRef pVarContainer As com.sap.bi.et.analyzer.api.variables.BExVariables, _
+                    ByRef iVarContainer As com.sap.bi.et.analyzer.api.variables.BExVariables, _
                     ByVal iQueryVariable As DataTable)
 
-        Dim lHierarchyLine As com.sap.bi.et.analyzer.api.variables.BExVariables.ActiveHierarchy = New com.sap.bi.et.analyzer.api.variables.BExVariables.ActiveHierarchy
+        Dim lActiveHierarchy As com.sap.bi.et.analyzer.api.variables.BExVariables.ActiveHierarchy = New com.sap.bi.et.analyzer.api.variables.BExVariables.ActiveHierarchy
         iSelections.Clear()
         ' The query table is consulted only when the variable has no values at all. A variable
         ' holding just the empty placeholder counts as having values and yields no selections
@@ -470,7 +465,7 @@ Public Class BExVarScreen
                     lSelection.ValueLowExtNC = lValue.GetValue.VarLowExt
                     If iVariable.VarType = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_hierarchy_node Then
                         lSelection.NodeIObjName = lValue.GetValue.HighInt
-                        lSelection.HierName = lHierarchyLine.Name
+                        lSelection.HierName = lActiveHierarchy.Name
                         lSelection.HierNameFlag = com.sap.bi.et.selector.api.SELTLowHighFlag.seltlowhighHIGH
                     End If
                     lSelection.InfoObjectName = iVariable.ObjectName
@@ -486,21 +481,21 @@ Public Class BExVarScreen
             ' Rows match by VNAM against either the variable's text or its name. The table needs
             ' columns VNAM, HIGH, LOW, IOBJNM, SIGN and OPT. A DBNull in any of them makes CStr
             ' throw InvalidCastException; VNAM is read for every row.
-            For Each nrow As DataRow In iQueryVariable.Rows
-                If CStr(nrow.Item("VNAM")) = iVariable.Text Or CStr(nrow.Item("VNAM")) = iVariable.Name Then
+            For Each lRow As DataRow In iQueryVariable.Rows
+                If CStr(lRow.Item("VNAM")) = iVariable.Text Or CStr(lRow.Item("VNAM")) = iVariable.Name Then
                     Dim lSelection As com.sap.bi.et.selector.api.ISelFullSelectedValue = iSelections.CreateSelectedValue()
                     lSelection.LowFlag = com.sap.bi.et.selector.api.SELTLowHighFlag.seltlowhighHIGH
                     ' An empty HIGH leaves the high values unset. Only operator BT marks the high
                     ' value as present.
-                    If CStr(nrow.Item("HIGH")) <> "" Then
-                        lSelection.ValueHighInt = CStr(nrow.Item("HIGH"))
-                        lSelection.ValueHighExt = CStr(nrow.Item("HIGH"))
+                    If CStr(lRow.Item("HIGH")) <> "" Then
+                        lSelection.ValueHighInt = CStr(lRow.Item("HIGH"))
+                        lSelection.ValueHighExt = CStr(lRow.Item("HIGH"))
                     End If
-                    lSelection.ValueLowInt = CStr(nrow.Item("LOW"))
-                    lSelection.ValueLowExt = CStr(nrow.Item("LOW"))
-                    lSelection.InfoObjectName = CStr(nrow.Item("IOBJNM"))
-                    lSelection.ValueSign = CStr(nrow.Item("SIGN"))
-                    lSelection.ValueOperator = CStr(nrow.Item("OPT"))
+                    lSelection.ValueLowInt = CStr(lRow.Item("LOW"))
+                    lSelection.ValueLowExt = CStr(lRow.Item("LOW"))
+                    lSelection.InfoObjectName = CStr(lRow.Item("IOBJNM"))
+                    lSelection.ValueSign = CStr(lRow.Item("SIGN"))
+                    lSelection.ValueOperator = CStr(lRow.Item("OPT"))
                     If lSelection.ValueOperator.Equals("BT") Then
                         lSelection.HighFlag = com.sap.bi.et.selector.api.SELTLowHighFlag.seltlowhighHIGH
                     End If
@@ -534,7 +529,7 @@ Public Class BExVarScreen
         Dim lMemberSetBexVariable As com.sap.bi.et.analyzer.api.variables.BExMemberSetVariable
         Dim lCurrentSelectedIndex As Integer
         Dim lNewListIndex As Integer
-        Dim lInGridObjectValues As ArrayList = New ArrayList
+        Dim lObjectValues As ArrayList = New ArrayList
         If iUseSelectedValue Then
             lCurrentSelectedIndex = iComboBox.SelectedIndex()
             If lCurrentSelectedIndex >= 0 Then
@@ -548,10 +543,10 @@ Public Class BExVarScreen
         lMemberSetBexVariable = CType(lVarLabel.nVariable, com.sap.bi.et.analyzer.api.variables.BExMemberSetVariable)
         lMemberSetBexVariable.SortObjectValues(iPresentationMode)
         lVarLabel.nIgnoreNextUiEvent = True 'Do NOT set DataSource immediately, since SelectedIndexChanged EventHandler may be triggered.
-        lInGridObjectValues.AddRange(lMemberSetBexVariable.GetObjectValues.Values)
+        lObjectValues.AddRange(lMemberSetBexVariable.GetObjectValues.Values)
         ' Assigning DataSource raises SelectedIndexChanged. ehMemberSetSelectionChanged sees the
         ' flag and returns instead of calling this method again.
-        iComboBox.DataSource = lInGridObjectValues
+        iComboBox.DataSource = lObjectValues
         iComboBox.ValueMember = cMemberSetComboBoxKey
         iComboBox.DisplayMember = cMemberSetComboBoxDisplayText
         ' The sort may have reordered the list, so the old index is not reused; the entry is found
@@ -571,15 +566,15 @@ Public Class BExVarScreen
         Dim lTextHeight As Integer
         Dim lCharWidth As Double
         Dim lNumOfCharsToRemove As Integer
-        Dim lHalfVariableDdWidth As Integer
+        Dim lRoughCutWidth As Integer
         GetWidthForFontAndText(iText, iLabel.Font, lTextWidth, lTextHeight)
         ' The rough cut leaves 50 pixels more than the label width. The character-by-character
         ' loop in AdjustTextForDisplay removes the rest by exact measurement. Example: a
         ' 40-character text measuring 300 pixels for a 199-pixel label has 300 - 249 = 51 pixels
         ' to cut at 7.5 pixels per character, so Ceiling(6.8) = 7 characters go and 33 remain.
-        lHalfVariableDdWidth = iLabel.Width + 50
-        If lTextWidth > lHalfVariableDdWidth Then
-            Dim lWidthToCut As Integer = lTextWidth - lHalfVariableDdWidth
+        lRoughCutWidth = iLabel.Width + 50
+        If lTextWidth > lRoughCutWidth Then
+            Dim lWidthToCut As Integer = lTextWidth - lRoughCutWidth
             lCharWidth = lTextWidth / (iText.Length)
             lNumOfCharsToRemove = CInt(Math.Ceiling(lWidthToCut / lCharWidth))
             AdjustTextRawly = iText.Substring(0, iText.Length - lNumOfCharsToRemove)
@@ -627,52 +622,52 @@ Public Class BExVarScreen
     Private Sub buildUiElements()
         'This Method creates the UI-Objects; they are moved calculated and moved to the right place
         'in BuildScreen()
-        Dim lCurrentVarA As com.sap.bi.et.analyzer.api.variables.BExVariable
-        Dim lVarNameText As TextBox
-        Dim lVarNameDd As ComboBox
-        Dim lVarNameSel As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox
+        Dim lCurrentVar As com.sap.bi.et.analyzer.api.variables.BExVariable
+        Dim lVarTextBox As TextBox
+        Dim lVarComboBox As ComboBox
+        Dim lVarSelector As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox
         Dim lSelContext As com.sap.bi.et.selector.api.SelContext
 
-        For Each lCurrentVarA In pSortedVars.Values
-            Select Case lCurrentVarA.VarType
+        For Each lCurrentVar In pSortedVars.Values
+            Select Case lCurrentVar.VarType
                 Case com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_variable_input_field, com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_time_variable_input_field
-                    lVarNameText = New TextBox
-                    lVarNameText.Tag = lCurrentVarA
-                    pDictVarkeyToUi.Item(lCurrentVarA.VarKey) = lVarNameText
+                    lVarTextBox = New TextBox
+                    lVarTextBox.Tag = lCurrentVar
+                    pDictVarkeyToUi.Item(lCurrentVar.VarKey) = lVarTextBox
                 Case Else
-                    If lCurrentVarA.ParameterSelection = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableParameterSelection.VAR_parameter_selection_memberset_selection Then
-                        lVarNameDd = New ComboBox
-                        AddHandler lVarNameDd.SelectedIndexChanged, AddressOf ehMemberSetSelectionChanged
-                        AddHandler lVarNameDd.Click, AddressOf ehMemberSetClick
-                        pDictVarkeyToUi.Item(lCurrentVarA.VarKey) = lVarNameDd
+                    If lCurrentVar.ParameterSelection = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableParameterSelection.VAR_parameter_selection_memberset_selection Then
+                        lVarComboBox = New ComboBox
+                        AddHandler lVarComboBox.SelectedIndexChanged, AddressOf ehMemberSetSelectionChanged
+                        AddHandler lVarComboBox.Click, AddressOf ehMemberSetClick
+                        pDictVarkeyToUi.Item(lCurrentVar.VarKey) = lVarComboBox
                     Else
-                        lSelContext = GetSelectorContext(lCurrentVarA)
+                        lSelContext = GetSelectorContext(lCurrentVar)
                         lSelContext.DisplayFormat = pPresentationMode
-                        lVarNameSel = New com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox
-                        lVarNameSel.IsNonExisitngMasterDataValuesSupported = com.sap.bi.et.analyzer.api.BExUtil.isActiveANA_NON_EXIST_MDVAL
-                        If lCurrentVarA.VarType = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_hierarchy_node Then
+                        lVarSelector = New com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox
+                        lVarSelector.IsNonExisitngMasterDataValuesSupported = com.sap.bi.et.analyzer.api.BExUtil.isActiveANA_NON_EXIST_MDVAL
+                        If lCurrentVar.VarType = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_hierarchy_node Then
                             If com.sap.bi.et.analyzer.api.BExUtil.isActiveANA_MAN_HIER_INPUT Then
                                 lSelContext.AllowExternalInput = True 'for BUG 36260
-                                lVarNameSel.IsEditable = True
-                                lVarNameSel.IsHierEditable = True
+                                lVarSelector.IsEditable = True
+                                lVarSelector.IsHierEditable = True
                             Else
-                                lVarNameSel.IsEditable = False
+                                lVarSelector.IsEditable = False
 
                             End If
                         Else
-                            lVarNameSel.IsEditable = True
+                            lVarSelector.IsEditable = True
                             If com.sap.bi.et.analyzer.api.BExUtil.isActiveANA_MAN_HIER_INPUT AndAlso com.sap.bi.et.analyzer.api.BExUtil.isActiveANA_NODE_VAR_RESOLVE Then
-                                lVarNameSel.IsVarNodeToResolve = True '20080124 puts regrouping
+                                lVarSelector.IsVarNodeToResolve = True '20080124 puts regrouping
                             End If
                         End If
-                        If lCurrentVarA.HelpAvailable = "" Then
+                        If lCurrentVar.HelpAvailable = "" Then
                             lSelContext.SelectionObject.AllowValueHelp = False
                         End If
-                        lVarNameSel.SelectorContext = lSelContext
-                        AddHandler lVarNameSel.ContextNeeded, AddressOf ehContextNeed
-                        AddHandler lVarNameSel.SelectionChanged, AddressOf ehSelectionChanged
-                        pDictVarkeyToUi.Item(lCurrentVarA.VarKey) = lVarNameSel
-                        pListKeyTextControls.Add(lVarNameSel)
+                        lVarSelector.SelectorContext = lSelContext
+                        AddHandler lVarSelector.ContextNeeded, AddressOf ehContextNeed
+                        AddHandler lVarSelector.SelectionChanged, AddressOf ehSelectionChanged
+                        pDictVarkeyToUi.Item(lCurrentVar.VarKey) = lVarSelector
+                        pListKeyTextControls.Add(lVarSelector)
                     End If
             End Select
         Next
@@ -687,20 +682,19 @@ Public Class BExVarScreen
     Private Sub BuildScreen()
         Dim lYposition As Integer = 0
         Dim lXPosition As Integer = 0
-        Dim lPanel1 As System.Windows.Forms.GroupBox = Nothing
+        Dim lGroupBox As System.Windows.Forms.GroupBox = Nothing
 
-        Dim lCurrentVarA As com.sap.bi.et.analyzer.api.variables.BExVariable
-        Dim nvalue As Boolean = True 'intila value for NO variable
+        Dim lCurrentVar As com.sap.bi.et.analyzer.api.variables.BExVariable
+        Dim lNoVariableVisible As Boolean = True 'intila value for NO variable
         Dim lHandle As String = "" 'Handle of last processed group
         Dim lInsertVisGroup As Boolean = True
 
         pUsablePanelWidth = Me.Width - 8 - 16
-        ' The literals equal cXSpacePanelToVar, cVariableDescWidth, cXSpaceDescToDd,
-        ' cXSpaceDdToText and cVariableValTextWidth, plus a right margin of 12. Because they are
-        ' written as literals, changing those constants does not change this width. Example:
-        ' Me.Width 668 gives a usable width of 644, a selector width of 644 - 436 = 208 and a text
-        ' box width of 644 - 460 = 184.
-        pVariableDDWidth = pUsablePanelWidth - 12 - 199 - 1 - 10 - 202 - 12
+        ' The selector takes what the name column, the value column, their gaps and a right margin
+        ' of 12 leave. Example: Me.Width 668 gives a usable width of 644, a selector width of
+        ' 644 - 436 = 208 and a text box width of 644 - 460 = 184.
+        pVariableDDWidth = pUsablePanelWidth - cXSpacePanelToVar - cVariableDescWidth - cXSpaceDescToDd _
+            - cXSpaceDdToText - cVariableValTextWidth - 12
         pVariableTextBoxWidth = pUsablePanelWidth - 460
 
         ' Group boxes, name labels and value labels are made anew below; the input controls stay.
@@ -712,85 +706,82 @@ Public Class BExVarScreen
             End If
         Next
         pnlVariables.Controls.Clear()
-        For Each lCurrentVarA In pSortedVars.Values
-            If lCurrentVarA.Personalized = com.sap.bi.et.analyzer.api.variables.BExVariable.VariablePersonalization.PERSONALIZATION_VARIABLE Or pVariables.Application.Properties.ShowPersVariables = True Then
-                nvalue = False
+        For Each lCurrentVar In pSortedVars.Values
+            If lCurrentVar.Personalized = com.sap.bi.et.analyzer.api.variables.BExVariable.VariablePersonalization.PERSONALIZATION_VARIABLE Or pVariables.Application.Properties.ShowPersVariables = True Then
+                lNoVariableVisible = False
                 ' A new group box starts whenever the handle differs from the previous visible
                 ' variable's handle. Variables are visited in rank order, so variables of one
                 ' handle share a box only when their ranks are contiguous. Interleaved handles
                 ' produce several boxes for the same data provider.
-                If lHandle <> lCurrentVarA.Handle Then
+                If lHandle <> lCurrentVar.Handle Then
                     If lInsertVisGroup Then
-                        lYposition += 2
+                        lYposition += cYSpaceGroupToPanel
                         lInsertVisGroup = False
                     Else
                         lYposition += 8
                         ' The previous box can be sized only now, when the next group begins and
                         ' its bottom is known: 8 pixels below its last row.
-                        lPanel1.Size = New System.Drawing.Size(pUsablePanelWidth - 8, lYposition - lPanel1.Location.Y)
+                        lGroupBox.Size = New System.Drawing.Size(pUsablePanelWidth - 8, lYposition - lGroupBox.Location.Y)
                         ' The box is a sibling of the variable controls in pnlVariables, not their
                         ' parent. Sending it to the back keeps labels and selectors drawn on top
                         ' and clickable.
-                        lPanel1.SendToBack()
-                        lYposition += 12
+                        lGroupBox.SendToBack()
+                        lYposition += cYSpaceGroupToGroup
                     End If
 
-                    lHandle = lCurrentVarA.Handle
-                    lPanel1 = New Windows.Forms.GroupBox
-                    lPanel1.Location = New System.Drawing.Point(4, lYposition)
-                    lPanel1.FlatStyle = Windows.Forms.FlatStyle.System
-                    lPanel1.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+                    lHandle = lCurrentVar.Handle
+                    lGroupBox = New Windows.Forms.GroupBox
+                    lGroupBox.Location = New System.Drawing.Point(cXSpacePanelToGroup, lYposition)
+                    lGroupBox.FlatStyle = Windows.Forms.FlatStyle.System
+                    lGroupBox.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
 
-                    lPanel1.Tag = New BExVarScreen.DataProviderTextKey(GetDataProvider(lCurrentVarA.Handle))
-                    Dim ldp As com.sap.bi.et.analyzer.api.BExDataProvider
-                    ldp = GetDataProvider(lCurrentVarA.Handle)
-                    lPanel1.Tag = New DataProviderTextKey(ldp)
-                    pnlVariables.Controls.Add(lPanel1)
-                    pListKeyTextControls.Add(lPanel1)
+                    lGroupBox.Tag = New DataProviderTextKey(GetDataProvider(lCurrentVar.Handle))
+                    pnlVariables.Controls.Add(lGroupBox)
+                    pListKeyTextControls.Add(lGroupBox)
                     lYposition = lYposition + cYSpaceGroupToVar
                 Else
-                    lYposition = lYposition + 4 'add cYSpace
+                    lYposition = lYposition + cYSpaceBetweenVariables
 
                 End If
 
 
                 Dim lVarNameLabel As New Label
-                lVarNameLabel.Tag = lCurrentVarA
+                lVarNameLabel.Tag = lCurrentVar
                 lVarNameLabel.TextAlign = ContentAlignment.MiddleLeft
-                lXPosition = 12
+                lXPosition = cXSpacePanelToVar
                 lVarNameLabel.Location = New System.Drawing.Point(lXPosition, lYposition)
                 lVarNameLabel.Size = New System.Drawing.Size(cVariableDescWidth, cVariableDescHeight)
                 lVarNameLabel.Anchor = AnchorStyles.Top Or AnchorStyles.Left
                 pnlVariables.Controls.Add(lVarNameLabel)
                 pListKeyTextControls.Add(lVarNameLabel)
-                lXPosition = lXPosition + 200
+                lXPosition = lXPosition + cVariableDescWidth + cXSpaceDescToDd
 
-                Select Case lCurrentVarA.VarType
+                Select Case lCurrentVar.VarType
                     Case com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_variable_input_field, com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_time_variable_input_field
-                        Dim lVarNameText As TextBox
-                        lVarNameText = CType(pDictVarkeyToUi.Item(lCurrentVarA.VarKey), TextBox)
-                        lVarNameText.Location = New System.Drawing.Point(lXPosition, lYposition)
-                        lVarNameText.Size = New System.Drawing.Size(pVariableTextBoxWidth, cVariableTextBoxHeight)
-                        lVarNameText.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
-                        pnlVariables.Controls.Add(lVarNameText)
+                        Dim lVarTextBox As TextBox
+                        lVarTextBox = CType(pDictVarkeyToUi.Item(lCurrentVar.VarKey), TextBox)
+                        lVarTextBox.Location = New System.Drawing.Point(lXPosition, lYposition)
+                        lVarTextBox.Size = New System.Drawing.Size(pVariableTextBoxWidth, cVariableTextBoxHeight)
+                        lVarTextBox.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+                        pnlVariables.Controls.Add(lVarTextBox)
                     Case Else
                         Dim lVariableText As New Label
-                        If lCurrentVarA.ParameterSelection = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableParameterSelection.VAR_parameter_selection_memberset_selection Then
-                            Dim lVarNameDd As ComboBox
-                            lVarNameDd = CType(pDictVarkeyToUi.Item(lCurrentVarA.VarKey), ComboBox)
-                            lVarNameDd.Tag = New VariableAndLabel(lCurrentVarA, lVariableText)
-                            lVarNameDd.Location = New System.Drawing.Point(lXPosition, lYposition)
-                            lVarNameDd.Size = New System.Drawing.Size(pVariableTextBoxWidth, cVariableDDHeight)
-                            lVarNameDd.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
-                            pnlVariables.Controls.Add(lVarNameDd)
+                        If lCurrentVar.ParameterSelection = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableParameterSelection.VAR_parameter_selection_memberset_selection Then
+                            Dim lVarComboBox As ComboBox
+                            lVarComboBox = CType(pDictVarkeyToUi.Item(lCurrentVar.VarKey), ComboBox)
+                            lVarComboBox.Tag = New VariableAndLabel(lCurrentVar, lVariableText)
+                            lVarComboBox.Location = New System.Drawing.Point(lXPosition, lYposition)
+                            lVarComboBox.Size = New System.Drawing.Size(pVariableTextBoxWidth, cVariableDDHeight)
+                            lVarComboBox.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+                            pnlVariables.Controls.Add(lVarComboBox)
                         Else
-                            Dim lVarNameSel As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox = _
-                                CType(pDictVarkeyToUi.Item(lCurrentVarA.VarKey), com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox)
-                            lVarNameSel.Tag = New VariableAndLabel(lCurrentVarA, lVariableText)
-                            lVarNameSel.Location = New System.Drawing.Point(lXPosition, lYposition)
-                            lVarNameSel.Size = New System.Drawing.Size(pVariableDDWidth, cVariableDDHeight)
-                            lVarNameSel.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
-                            pnlVariables.Controls.Add(lVarNameSel)
+                            Dim lVarSelector As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox = _
+                                CType(pDictVarkeyToUi.Item(lCurrentVar.VarKey), com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox)
+                            lVarSelector.Tag = New VariableAndLabel(lCurrentVar, lVariableText)
+                            lVarSelector.Location = New System.Drawing.Point(lXPosition, lYposition)
+                            lVarSelector.Size = New System.Drawing.Size(pVariableDDWidth, cVariableDDHeight)
+                            lVarSelector.Anchor = AnchorStyles.Top Or AnchorStyles.Left Or AnchorStyles.Right
+                            pnlVariables.Controls.Add(lVarSelector)
                         End If
                         lXPosition = lXPosition + pVariableDDWidth + cXSpaceDdToText
                         lVariableText.Location = New System.Drawing.Point(lXPosition, lYposition)
@@ -799,23 +790,23 @@ Public Class BExVarScreen
                         lVariableText.TextAlign = ContentAlignment.MiddleLeft
                         pnlVariables.Controls.Add(lVariableText)
                 End Select
-                lYposition = lYposition + 21
+                lYposition = lYposition + cVariableDescHeight
             End If
         Next
         ' No variable is visible. The values are submitted without showing anything, and setting
         ' DialogResult closes a modal form. BuildScreen also runs after personalization and
         ' variant changes, so a state with no visible variable ends the dialog there too.
-        If nvalue Then
+        If lNoVariableVisible Then
             'no visible elements, so don't display the window at all
             pVariables.SubmitVariables(False, False)
             Me.DialogResult = System.Windows.Forms.DialogResult.OK
         Else
             'last persval group before first nonpers
             lYposition = lYposition + cYSpaceGroupToVar
-            ' lPanel1 is set here, because nvalue becomes False only after a visible variable has
-            ' opened a group.
-            lPanel1.Size = New System.Drawing.Size(pUsablePanelWidth - 8, lYposition - lPanel1.Location.Y)
-            lPanel1.SendToBack()
+            ' lGroupBox is set here, because lNoVariableVisible becomes False only after a visible
+            ' variable has opened a group.
+            lGroupBox.Size = New System.Drawing.Size(pUsablePanelWidth - 8, lYposition - lGroupBox.Location.Y)
+            lGroupBox.SendToBack()
         End If
 
         ' 92 equals the designer height of pnlVariables, so the panel ends up lYposition pixels
@@ -834,7 +825,7 @@ Public Class BExVarScreen
 
         If com.sap.bi.et.analyzer.api.BExUtil.isActiveANA_VAR_MSG_COMP Then
             ' New ErrorMessage 
-            Dim vImage As System.Drawing.Image = Nothing
+            Dim lImage As System.Drawing.Image = Nothing
             Dim lMessages As com.sap.bi.et.analyzer.api.BExMessages = pVariables.Application.Messages
 
             ' A popup left open by an earlier call is closed, so at most one is shown.
@@ -849,19 +840,19 @@ Public Class BExVarScreen
                 lblMessages.Text = "       " & BExVariableTexts.ThereAreMessages
                 Select Case lMessages.WorstMessageType
                     Case Analyzer.API.BExMessage.MessageType.bemtGeneralError
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantYellow)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantYellow)
                     Case Analyzer.API.BExMessage.MessageType.bemtError
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantRed)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantRed)
                     Case Analyzer.API.BExMessage.MessageType.bemtInfo
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantBlue)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantBlue)
                     Case Analyzer.API.BExMessage.MessageType.bemtGoods
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantBlue)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantBlue)
                     Case Analyzer.API.BExMessage.MessageType.bemtWarning
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantGreen)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantGreen)
                     Case Analyzer.API.BExMessage.MessageType.bemtErrorMeasure
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantYellow)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantYellow)
                 End Select
-                lblMessages.Image = vImage
+                lblMessages.Image = lImage
 
                 pMessagePopup = com.sap.bi.et.analyzer.api.BExApiSession.UiFactory.CreateMessagePopup(lMessages)
                 If Not lMessages.Displayed Then
@@ -913,7 +904,7 @@ Public Class BExVarScreen
 
         If com.sap.bi.et.analyzer.api.BExUtil.isActiveANA_VAR_MSG_COMP Then
             ' New ErrorMessage 
-            Dim vImage As System.Drawing.Image = Nothing
+            Dim lImage As System.Drawing.Image = Nothing
             Dim lMessages As com.sap.bi.et.analyzer.api.BExMessages = pVariables.Application.Messages
 
             If Not pMessagePopup Is Nothing AndAlso pMessagePopup.Visible Then
@@ -929,20 +920,20 @@ Public Class BExVarScreen
 
                 Select Case lMessages.WorstMessageType
                     Case Analyzer.API.BExMessage.MessageType.bemtGeneralError
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantYellow)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantYellow)
                     Case Analyzer.API.BExMessage.MessageType.bemtError
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantRed)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantRed)
                     Case Analyzer.API.BExMessage.MessageType.bemtInfo
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantBlue)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantBlue)
                     Case Analyzer.API.BExMessage.MessageType.bemtGoods
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantBlue)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantBlue)
                     Case Analyzer.API.BExMessage.MessageType.bemtWarning
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantGreen)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantGreen)
                     Case Analyzer.API.BExMessage.MessageType.bemtErrorMeasure
-                        vImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantYellow)
+                        lImage = com.sap.bi.et.common.BExSharedImageList.Image(com.sap.bi.et.common.BExSharedImageList.BExImage.bexImgImportantYellow)
                 End Select
 
-                lblMessages.Image = vImage
+                lblMessages.Image = lImage
 
                 pMessagePopup = com.sap.bi.et.analyzer.api.BExApiSession.UiFactory.CreateMessagePopup(lMessages)
                 If Not lMessages.Displayed Then
@@ -1118,22 +1109,22 @@ Public Class BExVarScreen
     End Sub
 
     Private Sub invalidateSelectorContexts()
-        Dim lCurrentVarA As com.sap.bi.et.analyzer.api.variables.BExVariable
+        Dim lCurrentVar As com.sap.bi.et.analyzer.api.variables.BExVariable
 
-        Dim lVarNameSel As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox
-        For Each lCurrentVarA In pSortedVars.Values
-            If lCurrentVarA.Personalized = com.sap.bi.et.analyzer.api.variables.BExVariable.VariablePersonalization.PERSONALIZATION_VARIABLE Or pVariables.Application.Properties.ShowPersVariables = True Then
-                Select Case lCurrentVarA.VarType
+        Dim lVarSelector As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox
+        For Each lCurrentVar In pSortedVars.Values
+            If lCurrentVar.Personalized = com.sap.bi.et.analyzer.api.variables.BExVariable.VariablePersonalization.PERSONALIZATION_VARIABLE Or pVariables.Application.Properties.ShowPersVariables = True Then
+                Select Case lCurrentVar.VarType
                     Case com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_variable_input_field, com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_time_variable_input_field
                         'ok, nothing to be done
                     Case Else
-                        If lCurrentVarA.ParameterSelection <> com.sap.bi.et.analyzer.api.variables.BExVariable.VariableParameterSelection.VAR_parameter_selection_memberset_selection Then
+                        If lCurrentVar.ParameterSelection <> com.sap.bi.et.analyzer.api.variables.BExVariable.VariableParameterSelection.VAR_parameter_selection_memberset_selection Then
                             ' nothing to be done for member set
-                            lVarNameSel = CType(pDictVarkeyToUi.Item(lCurrentVarA.VarKey), _
+                            lVarSelector = CType(pDictVarkeyToUi.Item(lCurrentVar.VarKey), _
                                 com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox)
-                            If Not lVarNameSel.SelectorContext Is Nothing AndAlso _
-                                    Not lVarNameSel.SelectorContext.SelectionObject Is Nothing Then
-                                lVarNameSel.SelectorContext.SelectionObject.MetaDataLoaded = False
+                            If Not lVarSelector.SelectorContext Is Nothing AndAlso _
+                                    Not lVarSelector.SelectorContext.SelectionObject Is Nothing Then
+                                lVarSelector.SelectorContext.SelectionObject.MetaDataLoaded = False
                             End If
                         End If
                 End Select
@@ -1177,23 +1168,23 @@ Public Class BExVarScreen
         Else ' no variants possible -  simulate
             ' Variants are unavailable. The combo shows one keyless entry whose text says why, and
             ' updateVariantButtons turns every variant button off, Save As included.
-            Dim lTmpText As String
+            Dim lNoVariantsText As String
             ' display a special text for variants why no variant is possible
             If pVariables.Application.ParentType = com.sap.bi.et.analyzer.api.variables.BExVariables.BExParentType.ParentTypeDataProvider Then
                 If pVariables.Application.Properties.ParentValue.Equals("") Then
-                    lTmpText = BExVariableTexts.NoVariantsPossibleNoDataProvider
+                    lNoVariantsText = BExVariableTexts.NoVariantsPossibleNoDataProvider
                 Else
-                    lTmpText = BExVariableTexts.NoVariantsPossibleDataProvider(pVariables.Application.Properties.ParentValue)
+                    lNoVariantsText = BExVariableTexts.NoVariantsPossibleDataProvider(pVariables.Application.Properties.ParentValue)
                 End If
             Else
-                lTmpText = BExVariableTexts.NoVariantsPossibleWorkbook
+                lNoVariantsText = BExVariableTexts.NoVariantsPossibleWorkbook
             End If
-            lVariant = New VariantInComboBox("", lTmpText) ' empty entry
+            lVariant = New VariantInComboBox("", lNoVariantsText) ' empty entry
             pVariantsInComboBox.Add(lVariant)
             cmbVariant.DataSource = pVariantsInComboBox
             cmbVariant.ValueMember = cVariantComboBoxKey
             cmbVariant.DisplayMember = cVariantComboBoxDisplayText
-            ttpVariableScreen.SetToolTip(cmbVariant, lTmpText)
+            ttpVariableScreen.SetToolTip(cmbVariant, lNoVariantsText)
             cmbVariant.SelectedIndex = 0
 
 
@@ -1205,29 +1196,29 @@ Public Class BExVarScreen
     ''' Only visible variables are written; hidden ones keep their container values.
     ''' </summary>
     Private Sub SetUiValuesToContainer()
-        Dim lCurrentVarA As com.sap.bi.et.analyzer.api.variables.BExVariable
+        Dim lCurrentVar As com.sap.bi.et.analyzer.api.variables.BExVariable
 
-        For Each lCurrentVarA In pSortedVars.Values
-            If lCurrentVarA.Personalized = com.sap.bi.et.analyzer.api.variables.BExVariable.VariablePersonalization.PERSONALIZATION_VARIABLE Or pVariables.Application.Properties.ShowPersVariables = True Then
-                setUiValueToVariable(lCurrentVarA)
+        For Each lCurrentVar In pSortedVars.Values
+            If lCurrentVar.Personalized = com.sap.bi.et.analyzer.api.variables.BExVariable.VariablePersonalization.PERSONALIZATION_VARIABLE Or pVariables.Application.Properties.ShowPersVariables = True Then
+                setUiValueToVariable(lCurrentVar)
             End If
         Next
     End Sub
 
     Private Sub setUiValueToVariable(ByRef iVariable As com.sap.bi.et.analyzer.api.variables.BExVariable)
-        Dim lVarNameText As TextBox
-        Dim lVarNameSel As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox
+        Dim lVarTextBox As TextBox
+        Dim lVarSelector As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox
         Dim lCbVariable As ComboBox
         Dim lValue As com.sap.bi.et.analyzer.api.variables.BExValues.VariableValue
         Select Case iVariable.VarType
             Case com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_variable_input_field, com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_time_variable_input_field
-                lVarNameText = CType(pDictVarkeyToUi.Item(iVariable.VarKey), TextBox)
+                lVarTextBox = CType(pDictVarkeyToUi.Item(iVariable.VarKey), TextBox)
                 iVariable.VariableValues.RemoveAll()
                 lValue = New com.sap.bi.et.analyzer.api.variables.BExValues.VariableValue()
                 lValue.VarID = iVariable.Name
                 lValue.VarHandle = iVariable.Handle
-                lValue.LowInt = lVarNameText.Text
-                lValue.VarLowExt = lVarNameText.Text
+                lValue.LowInt = lVarTextBox.Text
+                lValue.VarLowExt = lVarTextBox.Text
                 iVariable.VariableValues.AddValue(lValue)
 
             Case Else
@@ -1241,25 +1232,25 @@ Public Class BExVarScreen
                     lValue.VarLowExt = lValue.LowInt
                     iVariable.VariableValues.AddValue(lValue)
                 Else
-                    lVarNameSel = CType(pDictVarkeyToUi.Item(iVariable.VarKey), com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox)
-                    setUiSelectorValueToVariable(iVariable, lVarNameSel.Selections)
+                    lVarSelector = CType(pDictVarkeyToUi.Item(iVariable.VarKey), com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox)
+                    setUiSelectorValueToVariable(iVariable, lVarSelector.Selections)
                 End If
 
         End Select
     End Sub
 
     Private Sub SetVarValuesToUi()
-        Dim lCurrentVarA As com.sap.bi.et.analyzer.api.variables.BExVariable
-        For Each lCurrentVarA In pSortedVars.Values
-            If lCurrentVarA.Personalized = com.sap.bi.et.analyzer.api.variables.BExVariable.VariablePersonalization.PERSONALIZATION_VARIABLE Or pVariables.Application.Properties.ShowPersVariables = True Then
-                Select Case lCurrentVarA.VarType
+        Dim lCurrentVar As com.sap.bi.et.analyzer.api.variables.BExVariable
+        For Each lCurrentVar In pSortedVars.Values
+            If lCurrentVar.Personalized = com.sap.bi.et.analyzer.api.variables.BExVariable.VariablePersonalization.PERSONALIZATION_VARIABLE Or pVariables.Application.Properties.ShowPersVariables = True Then
+                Select Case lCurrentVar.VarType
                     Case com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_variable_input_field, com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_time_variable_input_field
-                        SetVarValueToTextBox(lCurrentVarA)
+                        SetVarValueToTextBox(lCurrentVar)
                     Case Else
-                        If lCurrentVarA.ParameterSelection = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableParameterSelection.VAR_parameter_selection_memberset_selection Then
-                            SetVarValueToMemberSetDropDown(lCurrentVarA)
+                        If lCurrentVar.ParameterSelection = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableParameterSelection.VAR_parameter_selection_memberset_selection Then
+                            SetVarValueToMemberSetDropDown(lCurrentVar)
                         Else
-                            SetVarValueToSelector(lCurrentVarA)
+                            SetVarValueToSelector(lCurrentVar)
                         End If
                 End Select
             End If
@@ -1275,24 +1266,24 @@ Public Class BExVarScreen
         ' The tag is rebuilt so that it refers to the variable object now in pSortedVars while
         ' keeping the same value label. nVariable is read-only, hence a new wrapper, which also
         ' resets nIgnoreNextUiEvent to False.
-        lVarLabel = CType(CType(lSelUICtrlDdBox, Control).Tag, VariableAndLabel)
+        lVarLabel = CType(lSelUICtrlDdBox.Tag, VariableAndLabel)
         lVarLabel = New VariableAndLabel(iVariable, lVarLabel.nLabel)
-        CType(lSelUICtrlDdBox, Control).Tag = lVarLabel
+        lSelUICtrlDdBox.Tag = lVarLabel
 
         lSelValues = lSelUICtrlDdBox.Selections()
         GetSelectorSelectionFromVariable(iVariable, lSelValues, pVariables)
         lSelUICtrlDdBox.Selections = lSelValues
         ' Query-table values are used only when three conditions hold: the container gave no
-        ' selection, iProcessCounter is below 2, and a table with rows was passed. Load raises the
+        ' selection, pProcessCounter is below 2, and a table with rows was passed. Load raises the
         ' counter to 2 after its automatic check, so this fallback applies only while the form is
         ' loading.
-        If lSelValues.Count = 0 And iProcessCounter < 2 And Not pQueryVariable Is Nothing Then
+        If lSelValues.Count = 0 And pProcessCounter < 2 And Not pQueryVariable Is Nothing Then
             If pQueryVariable.Rows.Count > 0 Then
                 GetSelectorSelectionFromQueryVariable(iVariable, lSelValues, pVariables, pQueryVariable)
                 lSelUICtrlDdBox.Selections = lSelValues
                 If lSelValues.Count <> 0 Then
                     ' distinguish between first and following calls
-                    iProcessCounter = 1
+                    pProcessCounter = 1
                 End If
             End If
 
@@ -1302,40 +1293,39 @@ Public Class BExVarScreen
     End Sub
 
     Private Sub SetVarValueToTextBox(ByVal iVariable As com.sap.bi.et.analyzer.api.variables.BExVariable)
-        Dim lVarNameText As TextBox
+        Dim lVarTextBox As TextBox
         Dim lText As String
         Dim lVarLabel As VariableAndLabel
 
         If pDictVarkeyToUi.Contains(iVariable.VarKey) Then
 
-            lVarNameText = CType(pDictVarkeyToUi.Item(iVariable.VarKey), TextBox)
+            lVarTextBox = CType(pDictVarkeyToUi.Item(iVariable.VarKey), TextBox)
 
-            lText = CType(iVariable.GetValueAsText(com.sap.bi.et.selector.api.SELTPresentation.seltpresText), String)
-            lVarNameText.Text = Trim(lText)
-            If TypeOf lVarNameText.Tag Is VariableAndLabel Then
-                lVarLabel = CType(lVarNameText.Tag, VariableAndLabel)
-                lVarNameText.Tag = New VariableAndLabel(iVariable, lVarLabel.nLabel)
+            lText = iVariable.GetValueAsText(com.sap.bi.et.selector.api.SELTPresentation.seltpresText)
+            lVarTextBox.Text = Trim(lText)
+            If TypeOf lVarTextBox.Tag Is VariableAndLabel Then
+                lVarLabel = CType(lVarTextBox.Tag, VariableAndLabel)
+                lVarTextBox.Tag = New VariableAndLabel(iVariable, lVarLabel.nLabel)
             Else
                 ' A text box tag stays a plain BExVariable, because btnPersonalize_Click casts it
                 ' directly.
-                lVarNameText.Tag = iVariable
+                lVarTextBox.Tag = iVariable
             End If
         End If
     End Sub
 
     Private Sub SetVarValueToMemberSetDropDown(ByVal iVariable As com.sap.bi.et.analyzer.api.variables.BExVariable)
-        Dim lVarNameDd As ComboBox
+        Dim lVarComboBox As ComboBox
         Dim lVarLabel As VariableAndLabel
-        pDictVarkeyToUi.Contains(iVariable.VarKey)
-        lVarNameDd = CType(pDictVarkeyToUi.Item(iVariable.VarKey), ComboBox)
-        lVarLabel = CType(lVarNameDd.Tag, VariableAndLabel)
+        lVarComboBox = CType(pDictVarkeyToUi.Item(iVariable.VarKey), ComboBox)
+        lVarLabel = CType(lVarComboBox.Tag, VariableAndLabel)
         lVarLabel = New VariableAndLabel(iVariable, lVarLabel.nLabel)
-        lVarNameDd.Tag = lVarLabel
+        lVarComboBox.Tag = lVarLabel
         ' The first value's key picks the entry. The list is sorted by key here and re-sorted in
         ' the current mode only when the user clicks it.
         Dim lValue As com.sap.bi.et.analyzer.api.variables.BExMemberSetValue = _
             CType(lVarLabel.nVariable.VariableValues.Item(0), com.sap.bi.et.analyzer.api.variables.BExMemberSetValue)
-        adaptMemberSetDropDown(lVarNameDd, com.sap.bi.et.selector.api.SELTPresentation.seltpresKey, False, lValue.Key)
+        adaptMemberSetDropDown(lVarComboBox, com.sap.bi.et.selector.api.SELTPresentation.seltpresKey, False, lValue.Key)
     End Sub
 
     Private Sub updateKeyTextDisplay()
@@ -1364,12 +1354,12 @@ Public Class BExVarScreen
         End Select
 
         Dim lControl As Control
-        Dim laVariant As com.sap.bi.et.analyzer.api.variables.BExVariable
-        Dim lDESCR As String
+        Dim lVariable As com.sap.bi.et.analyzer.api.variables.BExVariable
+        Dim lDescription As String
         Dim lIsMandatory As Boolean
         Dim lDispVariableTextNew As String
-        Dim laLabel As Label
-        Dim win As System.Windows.Forms.Control
+        Dim lLabel As Label
+        Dim lInputControl As System.Windows.Forms.Control
         ' pListKeyTextControls holds group boxes, name labels and selectors; value labels are not
         ' in it. Name labels are tagged with their BExVariable. The full caption goes into the
         ' tooltip, and the shortened one becomes the input control's accessible name.
@@ -1379,36 +1369,33 @@ Public Class BExVarScreen
                 lDataProvider = CType(lControl.Tag, BExVarScreen.DataProviderTextKey)
                 lControl.Text = lDataProvider.getDisplayText(pPresentationMode)
             ElseIf TypeOf (lControl) Is Label Then
-                laVariant = CType(lControl.Tag, com.sap.bi.et.analyzer.api.variables.BExVariable)
-                laLabel = CType(lControl, Label)
+                lVariable = CType(lControl.Tag, com.sap.bi.et.analyzer.api.variables.BExVariable)
+                lLabel = CType(lControl, Label)
                 Select Case pPresentationMode
                     Case com.sap.bi.et.selector.api.SELTPresentation.seltpresKey
-                        lDESCR = laVariant.Name
+                        lDescription = lVariable.Name
                     Case com.sap.bi.et.selector.api.SELTPresentation.seltpresText
-                        lDESCR = laVariant.Text
+                        lDescription = lVariable.Text
                     Case com.sap.bi.et.selector.api.SELTPresentation.seltpresKeyText
-                        lDESCR = "[" & laVariant.Name & "] " & laVariant.Text
+                        lDescription = "[" & lVariable.Name & "] " & lVariable.Text
                     Case com.sap.bi.et.selector.api.SELTPresentation.seltpresTextKey
-                        lDESCR = laVariant.Text & " [" & laVariant.Name & "]"
+                        lDescription = lVariable.Text & " [" & lVariable.Name & "]"
                     Case Else
-                        lDESCR = laVariant.Text
+                        lDescription = lVariable.Text
                 End Select
                 lIsMandatory = False
-                If laVariant.EntryType = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableEntryType.INPUT_MANDATORY _
-                        Or laVariant.EntryType = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableEntryType.INPUT_MANDATORY_AT_RUNTIME Then
-                    lDESCR = lDESCR & "(*)"
+                If lVariable.EntryType = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableEntryType.INPUT_MANDATORY _
+                        Or lVariable.EntryType = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableEntryType.INPUT_MANDATORY_AT_RUNTIME Then
+                    lDescription = lDescription & "(*)"
                     lIsMandatory = True
                 End If
-                lDispVariableTextNew = AdjustTextForDisplay(lDESCR, laLabel, lIsMandatory)
+                lDispVariableTextNew = AdjustTextForDisplay(lDescription, lLabel, lIsMandatory)
                 lControl.Text = lDispVariableTextNew
-                ttpVariableScreen.SetToolTip(lControl, lDESCR)
-                win = CType(pDictVarkeyToUi.Item(laVariant.VarKey), System.Windows.Forms.Control)
-                If TypeOf win Is com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox Then
-                    CType(win, com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox).AccessibleName = lDispVariableTextNew
-                ElseIf TypeOf win Is ComboBox Then
-                    CType(win, ComboBox).AccessibleName = lDispVariableTextNew
-                ElseIf TypeOf win Is TextBox Then
-                    CType(win, TextBox).AccessibleName = lDispVariableTextNew
+                ttpVariableScreen.SetToolTip(lControl, lDescription)
+                lInputControl = CType(pDictVarkeyToUi.Item(lVariable.VarKey), System.Windows.Forms.Control)
+                If TypeOf lInputControl Is com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox _
+                        OrElse TypeOf lInputControl Is ComboBox OrElse TypeOf lInputControl Is TextBox Then
+                    lInputControl.AccessibleName = lDispVariableTextNew
                 End If
             ElseIf TypeOf (lControl) Is com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox Then
                 CType(lControl, com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox).ChangeDisplayFormat(pPresentationMode)
@@ -1421,14 +1408,14 @@ Public Class BExVarScreen
     Private Sub updateVariantKeyText()
         'update key parts in cmbVariant
         Dim lNewListSortedVariants As ArrayList
-        Dim labVariantInCmb As VariantInComboBox = Nothing
+        Dim lVariantInCmb As VariantInComboBox = Nothing
         Dim lCurrentListIndex As Integer
         lNewListSortedVariants = New ArrayList
 
         If pVariables.Application.areVariantsPossible Then
-            For Each labVariantInCmb In pVariantsInComboBox
-                labVariantInCmb.setPresentation(pPresentationMode)
-                lNewListSortedVariants.Add(labVariantInCmb) 'copy reference to new list
+            For Each lVariantInCmb In pVariantsInComboBox
+                lVariantInCmb.setPresentation(pPresentationMode)
+                lNewListSortedVariants.Add(lVariantInCmb) 'copy reference to new list
             Next
             ' Sorting uses VariantInComboBox.CompareTo, which compares Text and not DisplayText.
             ' The order is therefore the same in every presentation mode, and the empty entry
@@ -1446,9 +1433,9 @@ Public Class BExVarScreen
             cmbVariant.SelectedIndex = lCurrentListIndex
 
             If lCurrentListIndex >= 0 Then
-                labVariantInCmb = CType(pVariantsInComboBox.Item(lCurrentListIndex), VariantInComboBox)
+                lVariantInCmb = CType(pVariantsInComboBox.Item(lCurrentListIndex), VariantInComboBox)
             End If
-            ttpVariableScreen.SetToolTip(cmbVariant, labVariantInCmb.DisplayText)
+            ttpVariableScreen.SetToolTip(cmbVariant, lVariantInCmb.DisplayText)
             pJustSetSelectedForTechnicalReason = False
         End If
     End Sub
@@ -1490,7 +1477,7 @@ Public Class BExVarScreen
                         Else
                             lVariableAndLabel = CType(CType(pDictVarkeyToUi.Item(lCurrentVar.VarKey), com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox).Tag, VariableAndLabel)
                         End If
-                        lValueText = CType(lVariableAndLabel.nVariable.GetValueAsText(com.sap.bi.et.selector.api.SELTPresentation.seltpresText), String)
+                        lValueText = lVariableAndLabel.nVariable.GetValueAsText(com.sap.bi.et.selector.api.SELTPresentation.seltpresText)
                         lDispText = AdjustTextForDisplay(lValueText, lVariableAndLabel.nLabel, False)
                         ttpVariableScreen.SetToolTip(lVariableAndLabel.nLabel, lValueText)
                         lVariableAndLabel.nLabel.Text = lDispText
@@ -1532,7 +1519,7 @@ Public Class BExVarScreen
     ''' </summary>
     Friend Function CreateExcludeVariablesList(Optional ByVal iVariantKey As String = "") As ArrayList
         Dim lExcludeList As New ArrayList
-        Dim lVariantList As New ArrayList
+        Dim lVariantList As ArrayList
         Dim lNewExcludeVariableInst As com.sap.bi.et.analyzer.api.variables.BExVariables.VariableDetails
         lNewExcludeVariableInst = New com.sap.bi.et.analyzer.api.variables.BExVariables.VariableDetails
 
@@ -1685,10 +1672,10 @@ Public Class BExVarScreen
         Dim lPersoData As Hashtable = New Hashtable
         ' Only selectors and text boxes are passed to personalization; member-set combo boxes are
         ' not. The Hashtable is keyed by variable object, one entry per control.
-        For Each lC As Control In pnlVariables.Controls
-            If TypeOf lC Is com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox Then
-                Dim lSelector As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox = CType(lC, com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox)
-                Dim lVarLabel As VariableAndLabel = CType(CType(lC, Control).Tag, VariableAndLabel)
+        For Each lControl As Control In pnlVariables.Controls
+            If TypeOf lControl Is com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox Then
+                Dim lSelector As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox = CType(lControl, com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox)
+                Dim lVarLabel As VariableAndLabel = CType(lControl.Tag, VariableAndLabel)
                 Dim lSelValues As com.sap.bi.et.selector.api.ISelFullSelectedValues = lSelector.Selections
                 Dim lVarSelected As New BexVarPersonalize.VariableSelections
                 lVarSelected.Variable = lVarLabel.nVariable
@@ -1696,9 +1683,9 @@ Public Class BExVarScreen
                 lVarSelected.selChanged = False
                 lPersoData.Add(lVarLabel.nVariable, lVarSelected)
 
-            ElseIf TypeOf lC Is TextBox Then
-                Dim lTextBox As TextBox = CType(lC, TextBox)
-                Dim lBexVarable As com.sap.bi.et.analyzer.api.variables.BExVariable = _
+            ElseIf TypeOf lControl Is TextBox Then
+                Dim lTextBox As TextBox = CType(lControl, TextBox)
+                Dim lBexVariable As com.sap.bi.et.analyzer.api.variables.BExVariable = _
                     CType(lTextBox.Tag, com.sap.bi.et.analyzer.api.variables.BExVariable)
 
                 ' A text-box value becomes a single selection whose low text and low internal
@@ -1709,10 +1696,10 @@ Public Class BExVarScreen
                 lValue.ValueLowInt = lTextBox.Text
                 lSelValues.Add(lValue)
                 Dim lVarSelected As New BexVarPersonalize.VariableSelections
-                lVarSelected.Variable = lBexVarable
+                lVarSelected.Variable = lBexVariable
                 lVarSelected.Selections = lSelValues
                 lVarSelected.selChanged = False
-                lPersoData.Add(lBexVarable, lVarSelected)
+                lPersoData.Add(lBexVariable, lVarSelected)
 
             Else
                 'do nothing
@@ -2037,12 +2024,12 @@ Public Class BExVarScreen
         Dim lCurrentAddinSelector As com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox
         Dim lVariable As com.sap.bi.et.analyzer.api.variables.BExVariable
         Dim lNewSelectorContext As com.sap.bi.et.selector.api.SelContext
-        Dim lHierName_Version_HierDate As com.sap.bi.et.analyzer.api.variables.BExVariables.ActiveHierarchy
+        Dim lActiveHierarchy As com.sap.bi.et.analyzer.api.variables.BExVariables.ActiveHierarchy
         Dim lHierarchyDate As Date
-        lHierName_Version_HierDate = New com.sap.bi.et.analyzer.api.variables.BExVariables.ActiveHierarchy
+        lActiveHierarchy = New com.sap.bi.et.analyzer.api.variables.BExVariables.ActiveHierarchy
 
         lCurrentAddinSelector = CType(iSender, com.sap.bi.et.selector.BExSelectorDialog.SelUICtrlDDBox)
-        lVariable = CType(CType(lCurrentAddinSelector, Control).Tag, VariableAndLabel).nVariable
+        lVariable = CType(lCurrentAddinSelector.Tag, VariableAndLabel).nVariable
         ' For editable hierarchy-node selectors, pending edits are checked first by running the
         ' Check button logic. If an error with Arbgb BRAIN and TextNR 643 remains, the selector is
         ' flagged and all messages are cleared. The method then returns without building a new
@@ -2067,7 +2054,7 @@ Public Class BExVarScreen
         ' The container receives the current screen values before GetF4Parameters, so value help
         ' is requested with what is on the screen now.
         SetUiValuesToContainer()
-        lResultF4Parameters = pVariables.GetF4Parameters(lVariable.VarKey, lHierName_Version_HierDate, True)
+        lResultF4Parameters = pVariables.GetF4Parameters(lVariable.VarKey, lActiveHierarchy, True)
         lCurrentAddinSelector.ContainsErrors = False
 
         'check HierarchyDate and convert it to a Date
@@ -2076,8 +2063,8 @@ Public Class BExVarScreen
         ' HierDate is read as eight digits, year, month, day, because "d" resolves to the
         ' ShortDatePattern set above. Another shape throws FormatException. Nothing or an empty
         ' string leaves lHierarchyDate at Date.MinValue.
-        If Not lHierName_Version_HierDate.HierDate Is Nothing AndAlso Not lHierName_Version_HierDate.HierDate = "" Then
-            lHierarchyDate = Date.ParseExact(lHierName_Version_HierDate.HierDate, "d", lDateTimeFormatInfoCurrent)
+        If Not lActiveHierarchy.HierDate Is Nothing AndAlso Not lActiveHierarchy.HierDate = "" Then
+            lHierarchyDate = Date.ParseExact(lActiveHierarchy.HierDate, "d", lDateTimeFormatInfoCurrent)
         End If
 
         If lVariable.VarType = com.sap.bi.et.analyzer.api.variables.BExVariable.VariableType.VAR_e_r_type_hierarchy Then
@@ -2089,7 +2076,7 @@ Public Class BExVarScreen
         Else
             lNewSelectorContext = com.sap.bi.et.selector.api.SELContextFactory.GetDefaultContext( _
                 lCurrentAddinSelector.SelectorContext.SelectionObject, lResultF4Parameters, _
-                lHierName_Version_HierDate.Name, lHierName_Version_HierDate.Version, lHierarchyDate, "", lHierName_Version_HierDate.HierSID.ToString)
+                lActiveHierarchy.Name, lActiveHierarchy.Version, lHierarchyDate, "", lActiveHierarchy.HierSID.ToString)
         End If
         lNewSelectorContext.SelectionObject.MaxRows = 100
         Dim lSelection As com.sap.bi.et.selector.api.ISelFullSelectedValue
@@ -2097,11 +2084,11 @@ Public Class BExVarScreen
             lSelection = lCurrentAddinSelector.Selections(ix)
             ' With no active hierarchy, every selection is marked as a flat list ("!FLATLIST", low
             ' flag). Otherwise each selection carries the hierarchy name with the high flag.
-            If lHierName_Version_HierDate.Name Is Nothing Then
+            If lActiveHierarchy.Name Is Nothing Then
                 lSelection.HierName = "!FLATLIST"
                 lSelection.HierNameFlag = com.sap.bi.et.selector.api.SELTLowHighFlag.seltlowhighLOW
             Else
-                lSelection.HierName = lHierName_Version_HierDate.Name
+                lSelection.HierName = lActiveHierarchy.Name
                 lSelection.HierNameFlag = com.sap.bi.et.selector.api.SELTLowHighFlag.seltlowhighHIGH
             End If
         Next
@@ -2146,25 +2133,25 @@ Public Class BExVarScreen
     End Sub
 
     Private Sub ehMemberSetSelectionChanged(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim lVarNameDd As ComboBox
+        Dim lVarComboBox As ComboBox
         Dim lVarLabel As VariableAndLabel
-        lVarNameDd = CType(sender, ComboBox)
-        lVarLabel = CType(lVarNameDd.Tag, VariableAndLabel)
+        lVarComboBox = CType(sender, ComboBox)
+        lVarLabel = CType(lVarComboBox.Tag, VariableAndLabel)
         If lVarLabel.nIgnoreNextUiEvent Then
             Exit Sub
         End If
         ' After a user pick, the list is re-sorted by key and the pick found again by key. The
         ' flag in the tag stops the events this raises.
-        adaptMemberSetDropDown(lVarNameDd, _
+        adaptMemberSetDropDown(lVarComboBox, _
             com.sap.bi.et.selector.api.SELTPresentation.seltpresKey, True)
 
         invalidateSelectorContexts()
     End Sub
 
     Private Sub ehMemberSetClick(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim lVarNameDd As ComboBox
-        lVarNameDd = CType(sender, ComboBox)
-        adaptMemberSetDropDown(lVarNameDd, pPresentationMode, True)
+        Dim lVarComboBox As ComboBox
+        lVarComboBox = CType(sender, ComboBox)
+        adaptMemberSetDropDown(lVarComboBox, pPresentationMode, True)
     End Sub
 
     Private Sub ehSaveAsDialogOk(ByVal iKey As String, ByVal iDescription As String)
@@ -2182,11 +2169,10 @@ Public Class BExVarScreen
 #Region "events handled by the UI object"
 
     Private Sub BExVarScreen_Activated(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Activated
-        Dim lConnected As Boolean = com.sap.bi.et.Communication.CommunicationFactory.Connected
         ' Activated fires on every activation. The flag shows errors only once, at the first
         ' activation while connected, so messages raised during construction appear once the form
         ' is visible.
-        If lConnected = True AndAlso pErrorsShownAfterShow = False Then
+        If com.sap.bi.et.Communication.CommunicationFactory.Connected AndAlso pErrorsShownAfterShow = False Then
             pErrorsShownAfterShow = True
             DisplayErrors()
         End If
@@ -2208,10 +2194,10 @@ Public Class BExVarScreen
         ' With query values supplied, Check runs once automatically, so the prefilled values pass
         ' the same frontend and server check as a user click. The counter then stops any further
         ' fallback to the table.
-        If iProcessCounter < 2 And Not pQueryVariable Is Nothing Then
+        If pProcessCounter < 2 And Not pQueryVariable Is Nothing Then
             If pQueryVariable.Rows.Count > 0 Then
                 btnCheck.PerformClick()
-                iProcessCounter = 2
+                pProcessCounter = 2
             End If
         End If
 
